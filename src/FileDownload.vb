@@ -1,7 +1,7 @@
 ''' <summary>
 ''' FileName, PartNumber and Area come from FileUpload.
 ''' </summary>
-Public Class FileDownload
+Partial Public Class FileDownload
     Inherits FileUpload
 
     ''' <summary>

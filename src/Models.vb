@@ -3,10 +3,8 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' The JsonProperty names fix the JSON keys, so renaming a property leaves serialization unchanged.
 ''' </summary>
-Public Class FileDownload
-    <JsonProperty("partNumber")> Property PartNumber As String
+Partial Public Class FileDownload
     <JsonProperty("cabinetSerial")> Property CabinetSerial As String
-    <JsonProperty("area")> Property Area As String
 
 
     <JsonProperty("fileOutputs")> Property FileOuputs As List(Of FileOutput)
