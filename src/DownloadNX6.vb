@@ -69,7 +69,7 @@ Public Class DownloadNX6
     End Function
     Private Function ParseVersion(version As String, ext As String) As String
         version = version.Replace(ext, "")
-        Dim items As String() = version.Split(New Char() {"v"c})
+        Dim items As String() = version.Split(New String() {"version", "v"}, StringSplitOptions.None)
         If (items.Length = 2) Then
             'versionX.XX.hex (format pre 6.2.2)
             version = items(1)

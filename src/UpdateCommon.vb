@@ -328,8 +328,7 @@ Public Class UpdateCommon
                             Do While endFrame = False
                                 If frmGlobal.inputBuffer(byte2) = BOOT_DLE Then
                                     byte2 = byte2 + 1
-                                End If
-                                If frmGlobal.inputBuffer(byte2) = BOOT_EOT Then
+                                ElseIf frmGlobal.inputBuffer(byte2) = BOOT_EOT Then
                                     endFrame = True
                                 End If
                                 dataFromEcu(ecuIndex) = frmGlobal.inputBuffer(byte2)
