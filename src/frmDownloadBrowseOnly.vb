@@ -42,21 +42,10 @@ Public Class frmDownloadBrowseOnly
         End Get
     End Property
 
-    Private Sub frmDownloadBrowseOnly_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ' This is the window whose handle usb registers for device notifications.
-        usb.FrmMy2 = Me
-    End Sub
-
     Private Sub frmDownloadBrowseOnly_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Closing in the middle of a write would leave the display half programmed.
         If BackgroundWorker1.IsBusy Then
             e.Cancel = True
-        End If
-    End Sub
-
-    Private Sub frmDownloadBrowseOnly_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        If usb.FrmMy2 Is Me Then
-            usb.FrmMy2 = Nothing
         End If
     End Sub
 

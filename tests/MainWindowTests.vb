@@ -1,4 +1,19 @@
+''' <summary>
+''' The main window's jobs, through its own menu and timer, on the stand-in controller.
+''' </summary>
 Public Class MainWindowTests
+
+    ''' <summary>
+    ''' Shows the main window on the test's UI thread, with the controller's frames cleared.
+    ''' </summary>
+    Private Sub startProgram()
+        initGlobalData()
+        usbDriverLoadedFlag = True
+        findTheEcu(False, False)
+        resetDefaultData()
+        MainWindow.Show()
+        MainWindow.Timer3.Enabled = False
+    End Sub
 
     <Fact>
     Public Sub StartReadsEverySettingFromTheController()
@@ -19,6 +34,80 @@ Public Class MainWindowTests
                 Assert.Equal(1234S, engineData.rpmMin)
                 Assert.Equal(321S, engineData.stage(2, 0).percentArray(5))
                 Assert.StartsWith("Controller online", MainWindow.statusLabel.Text)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AChangeInAWindowIsWrittenAndComesBackOnConnect()
+        Ui.Run(
+            Sub()
+                startProgram()
+                MainWindow.menuInputConfig.PerformClick()
+                brateLor.My.MyProject.Forms.frmConfig.controllerCombo.SelectedIndex = 2
+                engineData.controllerType = 0
+
+                MainWindow.menuConnect.PerformClick()
+                Assert.Contains("Controller Found.", Ui.Messages)
+                Assert.Equal(CByte(2), engineData.controllerType)
+                ' Controller type 2 drives AFR Control in place of outputs 1 and 2.
+                Assert.True(MainWindow.menuAfrControl.Enabled)
+                Assert.False(MainWindow.menuOutput1.Enabled)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TimerFillsRealTimeDataFromTheController()
+        Dim sensors As String = IO.Path.GetTempFileName()
+        ' Bytes 2-3 of the sensors frame are the rpm, high byte first: &H0BB8 = 3000.
+        IO.File.WriteAllText(sensors, "0C 0B B8 01" & vbLf)
+        Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
+        Try
+            Ui.Run(
+                Sub()
+                    startProgram()
+                    realTimeData.rpm.raw = 0
+                    MainWindow.Timer3.Enabled = True
+                    Dim endTime As DateTime = Now.AddSeconds(5)
+                    While realTimeData.rpm.raw = 0 And Now < endTime
+                        Application.DoEvents()
+                    End While
+                    Assert.Equal(3000.0!, realTimeData.rpm.raw)
+                End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
+            IO.File.Delete(sensors)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveDataReportsTheControllersCount()
+        Ui.Run(
+            Sub()
+                startProgram()
+                writeConfig()
+                writeWheelie()
+                MainWindow.menuSaveData.PerformClick()
+                ' The stand-in counts the frames it holds: config and wheelie.
+                Assert.Contains("Data Saved: 2", Ui.Messages)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ResetToDefaultsClearsWhatWasWritten()
+        Ui.Run(
+            Sub()
+                startProgram()
+                engineData.rpmMax = 9000
+                writeConfig()
+                Ui.Answer = myMsgBoxAnswer.No
+                MainWindow.menuResetDefaults.PerformClick()
+                Assert.Equal(9000S, engineData.rpmMax)
+
+                Ui.Answer = myMsgBoxAnswer.Yes
+                MainWindow.menuResetDefaults.PerformClick()
+                Assert.Equal(0S, engineData.rpmMax)
             End Sub)
     End Sub
 
