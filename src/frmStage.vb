@@ -49,10 +49,9 @@ Public Class frmStage
         Me.DoubleBuffered = True
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
 
-        ' j = 10 gives 11 slots per array. The 11 data points and the 11 horizontal grid lines
-        ' (yGridNum + 1) both need this size. The cursor arrays hold the two ends of the cursor
-        ' line.
-        Dim j As Byte = 10
+        ' One slot per point of the stage's curve, which is also enough for the 11 horizontal grid
+        ' lines (yGridNum + 1). The cursor arrays hold the two ends of the cursor line.
+        Dim j As Byte = UBound(engineData.stage(myIndex, 0).percentArray)
         With graphData                              ' allocate 2d arrays for plot data
             ReDim .xData(j), .yData(j), .xRaw(j), .yRaw(j)
             ReDim .xGrid(j), .xGridRaw(j), .yGrid(j), .yGridRaw(j)
@@ -1047,8 +1046,8 @@ Public Class frmStage
 
         With graphData
             Dim i As Integer
-            ' Only points 0 to 10 are plotted, because the graph arrays were sized to 11 in the
-            ' constructor. xMin and xMax come from the first and eleventh ramp values.
+            ' Every point of the curve is plotted. xMin and xMax come from the first and last ramp
+            ' values.
             For i = 0 To UBound(.xRaw)
                 .xRaw(i) = myXdata(i)
                 .yRaw(i) = myData(i)

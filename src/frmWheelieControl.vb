@@ -1034,7 +1034,7 @@ Public Class frmWheelieControl
         Return w
     End Function
     Private Function ecuUnitsTowheelie(x As Short) As Single
-        Dim w As Short
+        Dim w As Single
         w = x
         w = ecuUnitsToVolts(x)
         Return w
