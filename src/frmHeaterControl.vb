@@ -146,7 +146,7 @@ Public Class frmHeaterControl
         With engineData
             ' An out-of-range stored channel falls back to item 0 and raises a critical message
             ' rather than throwing on SelectedIndex.
-            If .heaterEnableChannel < UBound(inputChannelArray) Then
+            If .heaterEnableChannel <= UBound(inputChannelArray) Then
                 myCombo.SelectedIndex = engineData.heaterEnableChannel
             Else
                 myCombo.SelectedIndex = 0
