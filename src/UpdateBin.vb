@@ -147,6 +147,7 @@ Partial Public Class UpdateBin
 
         Catch ex
             log.LogAppend(ex.Message & " (ReadImageFile)")
+            uploadSuccess = False
         End Try
 
 
