@@ -4,7 +4,6 @@
 ' only what usb.vb calls, written from those calls.
 '
 ' There is one device, the stand-in display (StandInDisplay.vb), which the first search starts.
-Option Strict On
 
 Public Class DeviceManagement
 

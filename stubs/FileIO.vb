@@ -11,7 +11,6 @@
 ' The class is in the global namespace on purpose: usb.vb (root namespace brateLor, with
 ' Microsoft.VisualBasic imported project-wide) writes plain FileIO.CreateFile, and the global
 ' namespace is searched before the imported namespace Microsoft.VisualBasic.FileIO.
-Option Strict On
 
 Imports System.IO
 Imports System.Runtime.CompilerServices

@@ -5,7 +5,6 @@
 ' A handle that FileIO.CreateFile opened on the stand-in display (StandInDisplay.vb) reports
 ' vendor &H4D8 and product &H3C, and 65-byte input and output reports (the report ID byte
 ' included). Any other handle fails HidD_GetAttributes and has no reports.
-Option Strict On
 
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32.SafeHandles

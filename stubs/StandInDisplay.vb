@@ -36,7 +36,6 @@
 ' was last erased to the highest (so a file's bytes line up with the .hex's, as
 ' objcopy -I ihex -O binary --gap-fill 0xff lays them out); the SFM image runs from address 0 to
 ' the highest address written. FlashBytes, FlashBaseAddress and SfmBytes let a test read them.
-Option Strict On
 
 Imports System.IO
 Imports System.Runtime.InteropServices
