@@ -944,6 +944,7 @@ myExit:
             j = 4
             i = 0
             .solenoidPercent(j).cal = ecuUnitsToPercent(CShort(.solenoidPercent(i).raw))
+            .solenoidValue(j) = .solenoidValue(i)
             If (.solenoidStatus(i) And 2) <> 0 Then .solenoidArm(j).cal = 1 Else .solenoidArm(j).cal = 0
             If (.solenoidStatus(i) And 4) <> 0 Then .solenoidGear(j).cal = 1 Else .solenoidGear(j).cal = 0
             If (.solenoidStatus(i) And 8) <> 0 Then .solenoidPercent(j).errorFlag = True Else .solenoidPercent(j).errorFlag = False

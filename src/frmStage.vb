@@ -1265,6 +1265,7 @@ Public Class frmStage
 
         With engineData.stage(myIndex, engineData.tuneIndex)
 
+            undoSave()
             numDat = UBound(.percentArray)
             For i = 0 To numDat
                 ' A straight line between the stored end percentages in ECU units. Example with 10
@@ -1273,7 +1274,6 @@ Public Class frmStage
                 .percentArray(i) = CInt(.percentStart + delta)
             Next
 
-            undoSave()
             loadData()
             writeStage(CByte(myIndex), engineData.tuneIndex)
 

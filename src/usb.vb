@@ -325,8 +325,9 @@ Module usb '--------------------------------------------------------------------
                             Dim dataReceivedFlag As Boolean = False
                             Dim count123 As Integer = 1
                             Do
-                                ' Data counts as received once any byte is nonzero. An all-zero
-                                ' report is never seen, so the loop then runs all 100,000,000
+                                ' Data counts as received once any byte is nonzero and
+                                ' GetInputReportData has cleared waitForDataFlag, so the read has
+                                ' filled the whole report. Otherwise the loop runs all 100,000,000
                                 ' passes. How long that takes depends on CPU speed, not on a time
                                 ' limit.
                                 For Each d As Integer In detailData
@@ -335,7 +336,7 @@ Module usb '--------------------------------------------------------------------
                                         Exit For
                                     End If
                                 Next
-                                If dataReceivedFlag = True Then Exit Do     'Dont hang around if we already have got the data from the Max6!
+                                If dataReceivedFlag = True And frmGlobal.waitForDataFlag = False Then Exit Do     'Dont hang around if we already have got the data from the Max6!
                                 count123 += 1
                             Loop Until count123 > 100000000
                             ' Runs whether or not the read finished, so after the pass limit it

@@ -227,6 +227,29 @@ Public Class ControllerLinkTests
     End Sub
 
     <Fact>
+    Public Sub ReadRealTimeRepeatsSolenoidZeroInSlotFourForAfrControl()
+        Dim sensors As String = Path.GetTempFileName()
+        Try
+            ' Solenoid 0's block: percent 500 (bytes 2-3), over-current 0, status 2 (armed),
+            ' time 0, value 3000 (bytes 8-9, &H0BB8), where AFR Control's cursor stands.
+            File.WriteAllText(sensors, "0A 01 F4 00 02 00 00 0B B8" & vbLf)
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
+            Online(
+                Sub()
+                    Assert.True(readRealTime())
+                    With realTimeData
+                        Assert.Equal(3000.0F, .solenoidValue(4))
+                        Assert.Equal(50.0F, .solenoidPercent(4).cal)
+                        Assert.Equal(1.0F, .solenoidArm(4).cal)
+                    End With
+                End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
+            File.Delete(sensors)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnUnknownCommandTakesTheControllerOffline()
         Ui.Run(
             Sub()

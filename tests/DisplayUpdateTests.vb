@@ -29,9 +29,10 @@ Public Class DisplayUpdateTests
             Sub()
                 initGlobalData()
                 Using window As New frmDownloadBrowseOnly()
+                    window.Show()
                     Assert.True(window.LoadNx6(nx6), window.txtVersions.Text)
                     Assert.True(window.LoadUpdateFiles(), frmGlobal.UpdateErrorException)
-                    Assert.True(window.RunUpdate(), frmGlobal.UpdateErrorException)
+                    Assert.True(OnAPoolThread(Function() window.RunUpdate()), frmGlobal.UpdateErrorException)
                 End Using
             End Sub)
 
@@ -39,6 +40,42 @@ Public Class DisplayUpdateTests
         Assert.Equal(first.Concat(second).ToArray(), StandInDisplay.FlashBytes)
         Assert.Equal(image, StandInDisplay.SfmBytes)
     End Sub
+
+    <Fact>
+    Public Sub AReplyIsTakenOnlyOnceItsReadHasEnded()
+        ' As in the window's BackgroundWorker: the exchanges run on a pool thread while the UI
+        ' thread pumps its messages. A reply taken before GetInputReportData has ended the read
+        ' can be cut short, so each must find the read ended and the version whole.
+        Dim failures As New List(Of String)
+        Ui.Run(
+            Sub()
+                initGlobalData()
+                Assert.True(usb.FindTheHid())
+                OnAPoolThread(
+                    Function()
+                        Dim display As New UpdateDisplay
+                        For n As Integer = 1 To 2000
+                            Dim found As Boolean = display.FindTheDisplay().GetAwaiter().GetResult()
+                            If frmGlobal.waitForDataFlag Or Not found Or display.displayVersionString <> "6.2.3" Then
+                                failures.Add(n & ": " & display.displayVersionString & " " & frmGlobal.UpdateErrorException)
+                            End If
+                        Next
+                        Return True
+                    End Function)
+            End Sub)
+        Assert.Empty(failures)
+    End Sub
+
+    ' Runs work on a pool thread, as the window's BackgroundWorker does, while this UI thread
+    ' pumps its messages (the progress the work reports), and gives its result.
+    Private Shared Function OnAPoolThread(work As Func(Of Boolean)) As Boolean
+        Dim running As Task(Of Boolean) = Task.Run(work)
+        Do Until running.IsCompleted
+            Application.DoEvents()
+            Threading.Thread.Sleep(1)
+        Loop
+        Return running.GetAwaiter().GetResult()
+    End Function
 
     <Fact>
     Public Sub GetVersionsFromPathReadsBothVersionForms()

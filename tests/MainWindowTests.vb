@@ -81,6 +81,55 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub UndoAfterResetToStraightLineBringsBackTheCurve()
+        Ui.Run(
+            Sub()
+                startProgram()
+                MainWindow.menuOutput1.PerformClick()
+                Dim output1 As frmStage = MainWindow.frmStageOne
+                ' Reset works on an enabled output.
+                engineData.stage(0, engineData.tuneIndex).enable = 1
+                engineData.stage(0, engineData.tuneIndex).percentArray(10) = 777
+                output1.loadData()
+
+                output1.ResetButton.PerformClick()
+                Assert.Equal(0S, engineData.stage(0, engineData.tuneIndex).percentArray(10))
+                output1.undoButton.PerformClick()
+                Assert.Equal(777S, engineData.stage(0, engineData.tuneIndex).percentArray(10))
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheHelloVersionsAndItsLabelMakesASuperUser()
+        Dim shown As String() = Nothing
+        Ui.Run(
+            Sub()
+                startProgram()
+                superUserFlag = False
+                MainWindow.menuFTDIConfig.Visible = False
+                ' Help > About is modal: the dialog is read and used from a timer while it shows.
+                Using user As New Timer With {.Interval = 20}
+                    AddHandler user.Tick,
+                        Sub()
+                            For Each about In Application.OpenForms.OfType(Of frmAbout)().ToList()
+                                user.Stop()
+                                shown = {about.lblECUVersion.Text, about.lblBootLoaderVersion.Text, about.lblHardwareRevLevel.Text, about.lblDisplayVersion.Text}
+                                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(about.lblSuperUser, {EventArgs.Empty})
+                                about.Close()
+                            Next
+                        End Sub
+                    user.Start()
+                    MainWindow.menuAbout.PerformClick()
+                End Using
+                Assert.True(superUserFlag)
+                Assert.True(MainWindow.menuFTDIConfig.Visible)
+            End Sub)
+        ' The stand-in's hello: firmware 4.1.0, boot loader 1.2.0, hardware 2, communication 1.
+        Assert.Equal({"4.1.0", "1.2.0", "2", "1"}, shown)
+    End Sub
+
+    <Fact>
     Public Sub SaveDataReportsTheControllersCount()
         Ui.Run(
             Sub()

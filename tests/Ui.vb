@@ -5,7 +5,8 @@ Imports System.Threading
 ''' <summary>
 ''' Runs a test's steps on one STA thread, as the program's UI thread runs them (the default
 ''' form instances of My.Forms belong to the thread that makes them), and answers every frmMsg
-''' box those steps show, so that no test waits for a person. Each box's text is kept in Messages.
+''' box those steps show, and closes every MsgBox, so that no test waits for a person. Each
+''' frmMsg box's text is kept in Messages.
 ''' </summary>
 Public Module Ui
     Public ReadOnly Messages As New List(Of String)
@@ -53,6 +54,10 @@ Public Module Ui
                 box.myMessageAnswer = Answer
                 box.Close()
             End If
+        Next
+        ' MsgBox shows Windows Forms' own message box form.
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            box.Close()
         Next
     End Sub
 End Module
