@@ -92,8 +92,10 @@ Public Class DownloadNX6
 
             If extractedFiles IsNot Nothing Then
                 For Each file As String In extractedFiles
-                    Me.SetFilesFromPath(file, area)
+                    If Not Me.SetFilesFromPath(file, area) Then Return False
                 Next
+            Else
+                Return False
             End If
             ZipFileAction(UpdateCommon.ZipAction.Delete, zipPath, area)
 
@@ -128,6 +130,8 @@ Public Class DownloadNX6
                     For Each Entry As ZipArchiveEntry In archive.Entries
                         If Entry.FullName.Contains(fileExt) Then
                             Dim FilePath As String = Path.GetFullPath(Path.Combine(extractPath, Entry.FullName))
+                            ' An entry whose path leads out of the extract folder is passed over.
+                            If Not FilePath.StartsWith(Path.GetFullPath(extractPath), StringComparison.Ordinal) Then Continue For
                             If zipAction = UpdateCommon.ZipAction.Extract Then
                                 Entry.ExtractToFile(FilePath)
                                 extractedFiles.Add(FilePath)
@@ -144,6 +148,7 @@ Public Class DownloadNX6
 
         Catch ex As Exception
             frmGlobal.UpdateErrorException = ex.Message
+            Return Nothing
         End Try
 
         Return extractedFiles

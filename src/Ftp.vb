@@ -32,19 +32,21 @@ Public Class Ftp
             Dim FtpUrl As String = UpdateSettings.FTPBaseURL
             Dim ManifestFile As String = UpdateSettings.FTPManifestFile
 
-            Dim request As Net.WebClient = New Net.WebClient()
-            request.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
+            Using request As Net.WebClient = New Net.WebClient()
+                request.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
 
-            Dim result As IO.Stream = request.OpenRead(FtpUrl + ManifestFile)
+                Using result As IO.Stream = request.OpenRead(FtpUrl + ManifestFile)
 
-            Dim reader As IO.StreamReader = New IO.StreamReader(result)
-            ' Only the first manifest line is read and appended to the base URL, so an empty
-            ' manifest yields the base URL alone.
-            Dim ManifestFileData As String = reader.ReadLine()
+                    Dim reader As IO.StreamReader = New IO.StreamReader(result)
+                    ' Only the first manifest line is read and appended to the base URL, so an empty
+                    ' manifest yields the base URL alone.
+                    Dim ManifestFileData As String = reader.ReadLine()
 
-            result.Close()
+                    result.Close()
 
-            Return FtpUrl + ManifestFileData
+                    Return FtpUrl + ManifestFileData
+                End Using
+            End Using
         Catch ex As Net.HttpListenerException
             frmGlobal.UpdateErrorException = ex.Message
             log.LogAppend(frmGlobal.UpdateErrorException & " - " & ex.Message & " (GetFTPNx6Path)")

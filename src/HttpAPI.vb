@@ -28,9 +28,9 @@ Public Class HttpAPI
             ' The bearer token goes into the shared client's default headers, so later
             ' requests, login included, still carry it.
             client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", token)
-            Dim response As HttpResponseMessage = client.PostAsJsonAsync(uri, fu).Result
-            ' A non-success status throws HttpRequestException, which the handler below turns
-            ' into a Nothing return.
+            Dim response As HttpResponseMessage = client.PostAsJsonAsync(uri, fu).GetAwaiter().GetResult()
+            ' A failed connection or a non-success status throws HttpRequestException, which the
+            ' handler below turns into a Nothing return.
             response.EnsureSuccessStatusCode()
             Dim bk = response.Content.ReadAsStringAsync
             Console.WriteLine(bk)
@@ -52,9 +52,9 @@ Public Class HttpAPI
             Dim uri = "https://localhost:44368/api/Authentication/login-user"
 
             ' This catch-all takes request, status and parsing failures, returning Nothing
-            ' without setting UpdateErrorException.
+            ' with the failure's message in UpdateErrorException.
             Try
-                Dim response As HttpResponseMessage = client.PostAsJsonAsync(uri, model).Result
+                Dim response As HttpResponseMessage = client.PostAsJsonAsync(uri, model).GetAwaiter().GetResult()
                 response.EnsureSuccessStatusCode()
                 Dim bk = response.Content.ReadAsStringAsync
                 Dim t = JsonConvert.DeserializeObject(Of Auth)(bk.Result)
@@ -62,6 +62,7 @@ Public Class HttpAPI
 
                 Return t
             Catch ex As System.Exception
+                frmGlobal.UpdateErrorException = ex.Message
                 Return Nothing
             End Try
         Catch e As HttpRequestException

@@ -134,6 +134,7 @@ Partial Public Class UpdateBin
                 ' write result is returned.
                 If Not uploadSuccess Or stopTaskFlag Then eofFound = True
                 indexJump += 32
+                If indexJump >= fileRaw.Length Then eofFound = True
                 index += 1
                 LinesCounted += 1
 

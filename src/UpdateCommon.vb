@@ -325,8 +325,8 @@ Public Class UpdateCommon
                         If frmGlobal.inputBuffer(byte2) = BOOT_SOH Then
                             ecuIndex = 0
                             byte2 = byte2 + 1
-                            Do While endFrame = False
-                                If frmGlobal.inputBuffer(byte2) = BOOT_DLE Then
+                            Do While endFrame = False And byte2 <= UBound(frmGlobal.inputBuffer)
+                                If frmGlobal.inputBuffer(byte2) = BOOT_DLE And byte2 < UBound(frmGlobal.inputBuffer) Then
                                     byte2 = byte2 + 1
                                 ElseIf frmGlobal.inputBuffer(byte2) = BOOT_EOT Then
                                     endFrame = True

@@ -79,6 +79,7 @@ Public Class frmUsbConfig
         Else
             ' Open first device in our list
             If (ftStatus = FT_STATUS.FT_OK) Then
+                If ftDevice.IsOpen Then ftDevice.Close()
                 ftStatus = ftDevice.OpenByIndex(0)
                 If (ftStatus = FT_STATUS.FT_OK) Then
                     myPrint("Device 1 - Open")

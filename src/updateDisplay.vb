@@ -38,10 +38,13 @@ Public Class UpdateDisplay
         If Await RunTask(BUTTON_FIND_DEVICE) = True Then
             If Await RunTask(BUTTON_GET_DISPLAY_VERSION) = True Then
                 ' Only a display reporting OK mode gets its boot sector erased and is found again.
-                ' The result of the erase itself is not checked.
                 If displayMode = DISPLAY_MODE_OK Then
                     'erase boot
-                    Await RunTask(BUTTON_ERASE_DISPLAY_BOOT)
+                    If Await RunTask(BUTTON_ERASE_DISPLAY_BOOT) = False Then
+                        frmGlobal.UpdateErrorException = "Failed BUTTON_ERASE_DISPLAY_BOOT"
+                        log.LogAppend(frmGlobal.UpdateErrorException & " (AutoLoadDisplay)")
+                        Return False
+                    End If
                     ' Blocks the calling thread for three seconds after the boot erase, before the
                     ' device is searched for again.
                     Thread.Sleep(3000)
@@ -202,6 +205,7 @@ Public Class UpdateDisplay
                 Next
                 dataToEcuLength = intelDataLength
                 _moreInfo = Await SendCommand(BOOT_COMMAND_DISPLAY_PROGRAM_FLASH)
+                If Not _moreInfo Then Exit For
 
 NextLine:
                 LinesCounted += 1
@@ -218,8 +222,8 @@ NextLine:
             _moreInfo = False
         End Try
 
-        ' The loop does not stop on a failed send. This holds the result of the last line sent, or
-        ' False if an exception ended the loop.
+        ' The loop stops on the first failed send. This holds False if a send failed or an
+        ' exception ended the loop.
         Return _moreInfo
     End Function
 

@@ -141,7 +141,7 @@ Module usb '--------------------------------------------------------------------
 
             MyHid.Capabilities = MyHid.GetDeviceCapabilities(hidHandle)
 
-            ' If registration returns False, the device still counts as found, but no read/write
+            ' If registration returns False, the device counts as not found, and no read/write
             ' handle or stream is created.
             If (Result = True) Then
 
@@ -159,11 +159,12 @@ Module usb '--------------------------------------------------------------------
 
                 hidHandle = FileIO.CreateFile(myDevicePathName, FileIO.GENERIC_READ Or FileIO.GENERIC_WRITE, FileIO.FILE_SHARE_READ Or FileIO.FILE_SHARE_WRITE, IntPtr.Zero, FileIO.OPEN_EXISTING, 0, 0)
 
-                ' If the read/write open fails, myDeviceDetected stays True and no new FileStream
-                ' is created.
+                ' If the read/write open fails, the device counts as not found and no new
+                ' FileStream is created.
                 If (hidHandle.IsInvalid = True) Then
 
                     REM		The returned handle isn't valid.
+                    myDeviceDetected = False
 
                 Else
                     REM		The returned handle is valid,
@@ -185,6 +186,9 @@ Module usb '--------------------------------------------------------------------
                     MyHid.FlushQueue(hidHandle)                     '   Discard any reports waiting in the input buffer. (From a prior instance of this application.)
 
                 End If
+            Else
+                myDeviceDetected = False
+                hidHandle.Close()
             End If
         Else
             REM		The device wasn't detected.
@@ -339,8 +343,12 @@ Module usb '--------------------------------------------------------------------
                                 If dataReceivedFlag = True And frmGlobal.waitForDataFlag = False Then Exit Do     'Dont hang around if we already have got the data from the Max6!
                                 count123 += 1
                             Loop Until count123 > 100000000
-                            ' Runs whether or not the read finished, so after the pass limit it
-                            ' copies whatever the buffer holds and still returns True.
+                            ' A read that has not ended by the pass limit fails the exchange and
+                            ' closes the connection, which ends the pending read.
+                            If frmGlobal.waitForDataFlag Then
+                                CloseCommunications()
+                                Return False
+                            End If
                             For x2 = 0 To detailData.Length - 1
                                 inputBuffer(x2) = detailData(x2)            'Copy new data to inputBuffer
                             Next
@@ -408,7 +416,7 @@ Module usb '--------------------------------------------------------------------
             Else
             End If
         Catch ex As Exception
-            UpdateErrorException = "Failed MODULE_NAME " & ex.Message
+            UpdateErrorException = "Failed " & MODULE_NAME & " " & ex.Message
         End Try
 
     End Sub

@@ -25,20 +25,27 @@ Public Class DisplayUpdateTests
         Dim nx6 As String = MakeNx6(Path.Combine(Path.GetTempPath(), "DisplayUpdateTests"), "update",
                                     Encoding.ASCII.GetBytes(hex), image)
 
-        Ui.Run(
-            Sub()
-                initGlobalData()
-                Using window As New frmDownloadBrowseOnly()
-                    window.Show()
-                    Assert.True(window.LoadNx6(nx6), window.txtVersions.Text)
-                    Assert.True(window.LoadUpdateFiles(), frmGlobal.UpdateErrorException)
-                    Assert.True(OnAPoolThread(Function() window.RunUpdate()), frmGlobal.UpdateErrorException)
-                End Using
-            End Sub)
+        Assert.True(UpdateThroughTheWindow(nx6), frmGlobal.UpdateErrorException)
 
         Assert.Equal(&H10100L, StandInDisplay.FlashBaseAddress)
         Assert.Equal(first.Concat(second).ToArray(), StandInDisplay.FlashBytes)
         Assert.Equal(image, StandInDisplay.SfmBytes)
+    End Sub
+
+    <Fact>
+    Public Sub ALineThatIsNotSentFailsTheUpdateAndEndsTheWrite()
+        ' The 54-byte record's frame (SOH, 62 body and CRC bytes, none escaped, EOT) is 64 bytes,
+        ' one more than a report carries, so its send fails; the record after it must not be sent.
+        Dim first As Byte() = Enumerable.Range(0, 16).Select(Function(i) CByte(&HA0 + i)).ToArray()
+        Dim big As Byte() = Enumerable.Range(0, 54).Select(Function(i) CByte(&H20 + i Mod &H40)).ToArray()
+        Dim hex As String = String.Join(vbCrLf, Record(4, 0, {0, 1}), Record(0, &H100, first),
+                                        Record(0, &H200, big), Record(0, &H300, first), Record(1, 0, {})) & vbCrLf
+        Dim nx6 As String = MakeNx6(Path.Combine(Path.GetTempPath(), "DisplayUpdateTests"), "midfail",
+                                    Encoding.ASCII.GetBytes(hex), {0})
+
+        Assert.False(UpdateThroughTheWindow(nx6))
+
+        Assert.Equal(first, StandInDisplay.FlashBytes)
     End Sub
 
     <Fact>
@@ -66,6 +73,23 @@ Public Class DisplayUpdateTests
         Assert.Empty(failures)
     End Sub
 
+    ' Loads the .nx6 into the update window and runs the update, as Choose .nx6 and Update do,
+    ' and gives whether the update succeeded.
+    Private Shared Function UpdateThroughTheWindow(nx6 As String) As Boolean
+        Dim updated As Boolean
+        Ui.Run(
+            Sub()
+                initGlobalData()
+                Using window As New frmDownloadBrowseOnly()
+                    window.Show()
+                    Assert.True(window.LoadNx6(nx6), window.txtVersions.Text)
+                    Assert.True(window.LoadUpdateFiles(), frmGlobal.UpdateErrorException)
+                    updated = OnAPoolThread(Function() window.RunUpdate())
+                End Using
+            End Sub)
+        Return updated
+    End Function
+
     ' Runs work on a pool thread, as the window's BackgroundWorker does, while this UI thread
     ' pumps its messages (the progress the work reports), and gives its result.
     Private Shared Function OnAPoolThread(work As Func(Of Boolean)) As Boolean
@@ -88,6 +112,12 @@ Public Class DisplayUpdateTests
         Assert.Equal("6.2.1", versions("LatestDisplayVersion"))
         Assert.Equal("1.0.12", versions("LatestBinVersion"))
         Assert.Equal("6.21", versions("LatestECUVersion"))
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFilesWithNoServerGivesNothing()
+        ' Nothing listens on the list's address on this machine, so the connection is refused.
+        Assert.Null(New HttpAPI().DownloadFiles("token"))
     End Sub
 
     <Fact>
