@@ -952,6 +952,7 @@ Public Class frmStage
                 myPath.AddLine(.xData(dataSize), .yData(dataSize), .xData(dataSize), .yGrid(0))  ' left edge of curve
                 myPath.AddLine(.xData(dataSize), .yGrid(0), .xData(0), .yGrid(0))               ' add bottom line
                 e.FillPath(plotFillBrush2, myPath)
+                myPath.Dispose()
 
                 For i = 0 To dataSize - 1               ' draw the outline
                     e.DrawLine(plotLinePen, .xData(i), .yData(i), .xData(i + 1), .yData(i + 1))         ' draw the curve
@@ -978,7 +979,7 @@ Public Class frmStage
                     e.FillEllipse(Brushes.Red, .xData(movePointIndex) - MARKER_SIZE, .yData(movePointIndex) - MARKER_SIZE, 2 * MARKER_SIZE, 2 * MARKER_SIZE)
                     updateInfoLabel(True)
                 Else
-                    updateInfoLabel(False)
+                    updateInfoLabel(hoverFlag)
                 End If
                 ' plot cursor
                 .xCursorRaw(0) = realTimeData.solenoidValue(myIndex)
@@ -1011,6 +1012,7 @@ Public Class frmStage
                         e.FillPolygon(cursorBrush, d)
                         e.DrawLine(plotCursorPen, .xCursor(0), .yCursor(0), .xCursor(1), .yCursor(1))   ' draw a vertical line at the cursor position
                     End If
+                    cursorBrush.Dispose()
 
                 Catch ex As Exception
                 End Try
@@ -1417,8 +1419,6 @@ Public Class frmStage
 
         Dim nMax As Integer = UBound(engineData.stage(myIndex, engineData.tuneIndex).percentArray)
         Dim myCopy(nMax) As Int16
-        ' Re-enabled by Timer1_Tick after the 1000 ms interval set below.
-        SmoothButton.Enabled = False                ' don't let the user process again until the timer expieres
         undoSave()
         For i = 0 To nMax
             myCopy(i) = engineData.stage(myIndex, engineData.tuneIndex).percentArray(i)
@@ -1432,6 +1432,9 @@ Public Class frmStage
         Next
 
         loadData()
+        ' Re-enabled by Timer1_Tick after the 1000 ms interval set below; set after loadData,
+        ' whose setupEnables enables it.
+        SmoothButton.Enabled = False                ' don't let the user process again until the timer expieres
         writeStage(CByte(myIndex), engineData.tuneIndex)
         Timer1.Interval = 1000
         Timer1.Enabled = True

@@ -459,6 +459,7 @@ Public Class frmWaterMethControl
                 path.AddLine(.xData(n), .yData(n), .xData(n), .yGrid(0)) ' end of line
                 path.AddLine(.xData(n), .yGrid(0), .xData(0), .yGrid(0)) ' bottom
                 e.FillPath(plotFillBrush2, path)
+                path.Dispose()
 
                 ' Vertical lines stop before the last point, which lies on the right border drawn
                 ' next.
@@ -480,7 +481,7 @@ Public Class frmWaterMethControl
                     e.FillEllipse(Brushes.Red, .xData(movePointIndex) - radius, .yData(movePointIndex) - radius, 2 * radius, 2 * radius)
                     updateInfoLabel(True)
                 Else
-                    updateInfoLabel(False)
+                    updateInfoLabel(hoverFlag)
                 End If
 
                 ' set up cursors
@@ -507,6 +508,7 @@ Public Class frmWaterMethControl
                     e.FillPolygon(myBrush, myArray)
                     e.DrawLine(plotCursorPen, .xCursor(0), .yCursor(0), .xCursor(1), .yCursor(1))
                 End If
+                myBrush.Dispose()
             End With
         End If
         Me.ResumeLayout()
@@ -693,12 +695,12 @@ Public Class frmWaterMethControl
         Dim ndiv As Integer
         Dim x1 As Single
         With frmGlobal.engineData.waterMethControl
+            undoSave()
             ndiv = UBound(.percentArray)
             For i As Integer = 0 To ndiv
                 x1 = (.percentEnd - .percentStart) / ndiv * i
                 .percentArray(i) = .percentStart + x1
             Next
-            undoSave()
             loadData()
             writeWaterMeth()
         End With
@@ -761,7 +763,6 @@ Public Class frmWaterMethControl
     Private Sub SmoothButton_Click(sender As Object, e As EventArgs) Handles SmoothButton.Click
         Dim size As Int16 = UBound(frmGlobal.engineData.waterMethControl.percentArray)
         Dim x(size) As Int16
-        SmoothButton.Enabled = False
         undoSave()
         ' Copy first so every point is averaged from unsmoothed neighbours rather than ones
         ' already changed in this pass.
@@ -778,6 +779,8 @@ Public Class frmWaterMethControl
             frmGlobal.engineData.waterMethControl.percentArray(i) = (x(i - 1) + 3 * x(i) + x(i + 1)) / 5
         Next
         loadData()
+        ' After loadData, whose setupEnables enables the button.
+        SmoothButton.Enabled = False
         writeWaterMeth()
         ' The button stays disabled for one second after each pass, spacing out repeated writes to
         ' the controller.

@@ -282,7 +282,7 @@ Public Class frmWheelieControl
             End Select
 
             rampUnits = "volts"
-            rampFormat = "F1"
+            rampFormat = "F2"
             rampName = ""
             rampMax = 3000
             rampMin = -3000
@@ -551,6 +551,7 @@ Public Class frmWheelieControl
                 g.AddLine(.xData(s), .yData(s), .xData(s), .yGrid(0))
                 g.AddLine(.xData(s), .yGrid(0), .xData(0), .yGrid(0))
                 e.FillPath(plotFillBrush2, g)
+                g.Dispose()
 
                 For iGrid = 0 To s - 1
                     e.DrawLine(Me.plotLinePen,
@@ -578,7 +579,7 @@ Public Class frmWheelieControl
                     e.FillEllipse(Brushes.Red, .xData(movePointIndex) - vertOffset, .yData(movePointIndex) - vertOffset, 2 * vertOffset, 2 * vertOffset)
                     updateInfoLabel(True)
                 Else
-                    updateInfoLabel(False)
+                    updateInfoLabel(hoverFlag)
                 End If
 
                 .xCursorRaw(0) = realTimeData.wheelieVolt.raw
@@ -606,6 +607,7 @@ Public Class frmWheelieControl
                     e.FillPolygon(redBrush, pt3)
                     e.DrawLine(Me.plotCursorPen, .xCursor(0), .yCursor(0), .xCursor(1), .yCursor(1))
                 End If
+                redBrush.Dispose()
             End With
         End If
         Me.ResumeLayout()
@@ -822,6 +824,7 @@ Public Class frmWheelieControl
         Dim ii As Short
         Dim ds As Single
 
+        undoSave()
         With engineData.wheelieControl
             maxCount = UBound(.percentArray)
             For i As Integer = 0 To maxCount
@@ -831,7 +834,6 @@ Public Class frmWheelieControl
                 .percentArray(i) = .percentStart + (ds)
             Next
         End With
-        undoSave()
         loadData()
         com.writeWheelie()
     End Sub
@@ -900,9 +902,6 @@ Public Class frmWheelieControl
         Dim nCount As Integer
         ii = UBound(engineData.wheelieControl.percentArray)
         Dim pTemp(ii) As Short
-        ' The button stays disabled until Timer1 fires one second later, so a quick series of
-        ' clicks cannot smooth and write the curve several times.
-        SmoothButton.Enabled = False
         undoSave()
 
         For ii = 0 To UBound(engineData.wheelieControl.percentArray)
@@ -916,6 +915,10 @@ Public Class frmWheelieControl
             engineData.wheelieControl.percentArray(ii) = CShort((pTemp(ii - 1) + 3 * pTemp(ii) + pTemp(ii + 1)) / 5)
         Next
         loadData()
+        ' The button stays disabled until Timer1 fires one second later, so a quick series of
+        ' clicks cannot smooth and write the curve several times. Set after loadData, whose
+        ' setupEnables enables it.
+        SmoothButton.Enabled = False
         com.writeWheelie()
         Timer1.Interval = 1000
         Timer1.Enabled = True

@@ -101,6 +101,81 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub UndoAfterResetToStraightLineBringsBackTheWaterMethAndWheelieCurves()
+        Ui.Run(
+            Sub()
+                startProgram()
+                ' Output 4 as Water/Meth opens the Water/Meth window.
+                engineData.stage4Type = 1
+                MainWindow.setupStage4Type()
+                MainWindow.menuWaterMeth.PerformClick()
+                MainWindow.menuWheelie.PerformClick()
+                Dim waterMeth As frmWaterMethControl = brateLor.My.MyProject.Forms.frmWaterMethControl
+                Dim wheelie As frmWheelieControl = brateLor.My.MyProject.Forms.frmWheelieControl
+                ' Reset works on an enabled feature; the ends are 0, so Reset makes every point 0.
+                engineData.waterMethControl.enable = 1
+                engineData.waterMethControl.percentArray(5) = 777
+                waterMeth.loadData()
+                engineData.wheelieControl.enable = 1
+                engineData.wheelieControl.percentArray(5) = 666
+                wheelie.loadData()
+
+                waterMeth.ResetButton.PerformClick()
+                wheelie.ResetButton.PerformClick()
+                Assert.Equal({0S, 0S}, {engineData.waterMethControl.percentArray(5), engineData.wheelieControl.percentArray(5)})
+                waterMeth.undoButton.PerformClick()
+                wheelie.undoButton.PerformClick()
+                Assert.Equal({777S, 666S}, {engineData.waterMethControl.percentArray(5), engineData.wheelieControl.percentArray(5)})
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WheelieVoltsBoxesKeepHundredthsWhenLeft()
+        Ui.Run(
+            Sub()
+                startProgram()
+                MainWindow.menuWheelie.PerformClick()
+                Dim wheelie As frmWheelieControl = brateLor.My.MyProject.Forms.frmWheelieControl
+                ' Ramp from 1.23 V to 3.63 V, in hundredths of a volt.
+                engineData.wheelieControl.enable = 1
+                engineData.wheelieControl.rampStart = 123
+                engineData.wheelieControl.rampEnd = 363
+                wheelie.loadData()
+                ' The boxes in order: start percent, final percent, start volts, final volts.
+                Dim startVolts As MyTextBox = wheelie.rampFrame.Controls.OfType(Of MyTextBox)().ElementAt(2)
+                Assert.Equal("1.23", startVolts.Text)
+
+                ' Leaving the box unedited keeps the ramp.
+                GetType(MyTextBox).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(startVolts, {EventArgs.Empty})
+                Assert.Equal(123S, engineData.wheelieControl.rampStart)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub HeaterShowsTheEnableVoltsOnceAnInputIsChosen()
+        Ui.Run(
+            Sub()
+                startProgram()
+                engineData.heaterEnable = 1
+                engineData.pressureEnable = 1
+                engineData.heaterEnableChannel = INPUT_CHANNEL_NOT_USED
+                MainWindow.menuHeater.PerformClick()
+                Dim heater As frmHeaterControl = brateLor.My.MyProject.Forms.frmHeaterControl
+                ' The main window's poll calls updateForm with each real-time reading.
+                heater.updateForm()
+
+                heater.Controls.OfType(Of MyComboBox)().Single().SelectedIndex = INPUT_CHANNEL_A1
+                Assert.Equal(CByte(INPUT_CHANNEL_A1), engineData.heaterEnableChannel)
+                heater.updateForm()
+                Dim enableVolts As Label = heater.Controls.OfType(Of Label)().Single(Function(l) l.Text.StartsWith("Enable "))
+                Assert.True(enableVolts.Visible)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AboutShowsTheHelloVersionsAndItsLabelMakesASuperUser()
         Dim shown As String() = Nothing
         Ui.Run(
