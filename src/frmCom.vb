@@ -44,7 +44,7 @@ Module frmCom
             tempString = "N/A"
             If ecuInBootModeFlag Then tempString = "In Boot"
             ' The search runs silently, with no message box and no status bar update.
-            If findTheEcu(False, False) Then
+            If findTheEcu(False, False) And ecuFoundFlag Then
                 outputData(0) = &H68
                 sendReceiveEcuData(outputData, 1, inputData, 16)
                 If inputData(3) <= 3 Then outString = tempString Else If ecuInBootModeFlag Then outString = tempString Else outString = inputData(3).ToString & "." & inputData(4).ToString & "." & inputData(5).ToString
@@ -378,7 +378,7 @@ myExit:
         Dim ack As Boolean
         ack = False
         outputData(0) = &H1E
-        sendReceiveEcuData(outputData, 1, inputData, 1)
+        ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         Return ack
     End Function
     Public Function readStage(ByVal index As Byte, ByVal tuneIndex As Byte) As comStatus
@@ -711,8 +711,8 @@ myExit:
 
             outputData(0) = &HA
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
+            If ack Then ack = checkSync(&H40, inputData)
             If ack Then
-                ack = checkSync(&H40, inputData)
                 With realTimeData
                     ' Four solenoid blocks of 8 bytes start at 2, 10, 18 and 26. Each holds
                     ' percent (2 bytes), over-current count (1), status (1), time in hundredths
@@ -783,8 +783,8 @@ myExit:
 
             outputData(0) = &HC
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
+            If ack Then ack = checkSync(&H40, inputData)
             If ack Then
-                ack = checkSync(&H40, inputData)
                 With realTimeData
                     .rpm.raw = unSignedIntConversion(inputData(2), inputData(3))
                     .rpm.validFlag = inputData(4)
@@ -839,8 +839,8 @@ myExit:
 
             outputData(0) = &H20
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
+            If ack Then ack = checkSync(&H40, inputData)
             If ack Then
-                ack = checkSync(&H40, inputData)
                 With realTimeData
                     .currentBits(0) = unSignedIntConversion(inputData(2), inputData(3))
                     .currentBits(1) = unSignedIntConversion(inputData(4), inputData(5))
@@ -1495,7 +1495,7 @@ myExit:
         If ecuOnline Then
             outputData(0) = &H2B
             ack = sendReceiveEcuData(outputData, 1, inputData, 260)
-            MsgBox("readDataAcqHeader Error")
+            If Not ack Then MsgBox("readDataAcqHeader Error")
             If ack Then
                 ack = checkSync(260, inputData)
                 If ack Then

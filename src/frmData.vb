@@ -245,6 +245,8 @@ Public Class frmData
                     myCols = 14
                 Case 22 To 24
                     myCols = 16
+                Case 25 To 27
+                    myCols = 18
                 Case Else
                     MsgBox("frmData: Fix this")
             End Select
@@ -452,8 +454,8 @@ Public Class frmData
                     End If
                 Else
                     myLabel(0).Text = "AFR Control Retard "
-                    If engineData.stage(2, engineData.tuneIndex).rampType = 1 Then
-                        myLabel(0).Text = myLabel(0).Text & " (Time " & realTimeData.solenoidTime(2).ToString("F2") & " sec)"
+                    If engineData.stage(4, engineData.tuneIndex).rampType = 1 Then
+                        myLabel(0).Text = myLabel(0).Text & " (Time " & realTimeData.solenoidTime(0).ToString("F2") & " sec)"
                     End If
                 End If
             Else
@@ -689,7 +691,7 @@ Public Class frmData
                 End If
             End With
         End If
-        If engineData.stage(1, engineData.tuneIndex).enable > 0 Then
+        If engineData.stage(1, engineData.tuneIndex).enable > 0 And engineData.controllerType <> 1 Then
             d = myLabel(1).Height
             dotLeft = myLabel(1).Left - d - x
             dotTop = myLabel(1).Top

@@ -250,6 +250,52 @@ Public Class ControllerLinkTests
     End Sub
 
     <Fact>
+    Public Sub RealTimeRepliesWithABadSyncLeaveTheDataAsTheyWere()
+        Dim sensors As String = Path.GetTempFileName()
+        Try
+            ' Solenoid 0's value 3000 (bytes 8-9) in the &H0A frame, rpm 3000 (bytes 2-3) in &H0C.
+            File.WriteAllText(sensors, "0A 00 00 00 00 00 00 0B B8" & vbLf & "0C 0B B8 01" & vbLf)
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
+            Online(
+                Sub()
+                    Assert.True(readRealTime())
+                    Assert.True(readRealTimeSensors())
+                    ' A reset's "Z" is left unread, so the next reply comes in one byte late:
+                    ' "Z" "P" "E" ..., with neither its header nor its footer in place.
+                    Assert.True(sendEcuData(New Byte() {&H3D}, 1))
+                    Assert.False(readRealTime())
+                    Assert.True(sendEcuData(New Byte() {&H3D}, 1))
+                    Assert.False(readRealTimeSensors())
+                    Assert.Equal(3000.0F, realTimeData.solenoidValue(0))
+                    Assert.Equal(3000.0F, realTimeData.rpm.raw)
+                End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
+            File.Delete(sensors)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ECUVersionIsNotAvailableWhenTheHelloGetsNoAnswer()
+        Ui.Run(
+            Sub()
+                initGlobalData() : usbDriverLoadedFlag = True
+                Assert.True(findTheEcu(False, False))          ' the hello answer holds 4.1.0
+                ' After the "Z" to a config write the controller takes the next 90 bytes as the
+                ' frame, so a hello sent now gets no answer.
+                Dim reply(511) As Byte
+                Assert.True(sendReceiveEcuData(New Byte() {&HE}, 1, reply, 1))
+                Try
+                    Assert.Equal("N/A", getECUVersion())
+                    Assert.Equal({"Communication Lost."}, Ui.Messages)
+                Finally
+                    sendEcuData(New Byte(89) {}, 90)            ' ends the frame; the rest is ignored
+                    resetDefaultData()
+                End Try
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AnUnknownCommandTakesTheControllerOffline()
         Ui.Run(
             Sub()

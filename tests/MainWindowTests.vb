@@ -205,6 +205,26 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub DataWindowShowsATuneWithEveryOutputAndInputEnabled()
+        Ui.Run(
+            Sub()
+                startProgram()
+                ' A tune as read from the controller: all five outputs (3 items each), six sensors,
+                ' water/meth, wheelie (2) and the three user inputs: 27 items, nine column pairs.
+                For i As Integer = 0 To 4
+                    engineData.stage(i, engineData.tuneIndex).enable = 1
+                Next
+                With engineData
+                    .rpmEnable = 1 : .tpsEnable = 1 : .mapEnable = 1 : .pressureEnable = 1 : .lambdaEnable = 1 : .speedEnable = 1
+                    .waterMethControl.enable = 1 : .wheelieControl.enable = 1
+                    .user(0).enable = 1 : .user(1).enable = 1 : .user(2).enable = 1
+                End With
+                MainWindow.menuData.PerformClick()
+                Assert.Equal(18, brateLor.My.MyProject.Forms.frmData.Controls.OfType(Of DataGridView)().Single().ColumnCount)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SaveDataReportsTheControllersCount()
         Ui.Run(
             Sub()
