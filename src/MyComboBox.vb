@@ -24,6 +24,9 @@ Public Class MyComboBox
             _onMouseWheel = False
         End If
         MyBase.OnMouseWheel(e)
+        ' A wheel that leaves the index as it was raises no change, so the flag is cleared once this
+        ' wheel message has been handled.
+        Me.BeginInvoke(New MethodInvoker(Sub() _onMouseWheel = False))
 
     End Sub
     Protected Overrides Sub OnSelectedIndexChanged(ByVal e As System.EventArgs)

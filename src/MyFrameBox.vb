@@ -37,6 +37,7 @@ Public Class MyFrameBox
         rect.Width -= 1
         'Draw border
         e.Graphics.DrawRectangle(pen, rect)
+        pen.Dispose()
         'Create rectangle for text
         Dim rect2 As Rectangle = ClientRectangle
         ' The caption sits 6 pixels from the left edge. Its rectangle is filled first so the
@@ -45,9 +46,13 @@ Public Class MyFrameBox
         rect2.Width = size.Width
         rect2.Height = size.Height
         'Remove border and fill with background color
-        e.Graphics.FillRectangle(New SolidBrush(BackColor), rect2)
+        Using brush As New SolidBrush(BackColor)
+            e.Graphics.FillRectangle(brush, rect2)
+        End Using
         'Draw Text
-        e.Graphics.DrawString(Text, Font, New SolidBrush(ForeColor), rect2)
+        Using brush As New SolidBrush(ForeColor)
+            e.Graphics.DrawString(Text, Font, brush, rect2)
+        End Using
     End Sub
 
 End Class

@@ -1735,6 +1735,7 @@ Partial Public Class frmConfig
 			com.writeConfig()
 			' Only the unit captions change here. The stored speed values are not rescaled.
 			updateUnits()
+			setupEnables()
 		End If
 	End Sub
 
@@ -1810,6 +1811,7 @@ Partial Public Class frmConfig
 			setupLambdaRanges()
 			loadData()
 			updateUnits()
+			setupEnables()
 		End If
 	End Sub
 	Private Sub controllerComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -2058,7 +2060,6 @@ Partial Public Class frmConfig
 
     Private Sub setupTab()
         ' The tabs are added in a fixed order: seven fixed tabs, then the three input tabs.
-        ' userText_LostFocus depends on that order.
         configTabControl = New TabControl
         Me.Controls.Add(configTabControl)
 
@@ -2213,7 +2214,7 @@ Partial Public Class frmConfig
 								 e.Bounds.Top, _
 								 e.Bounds.Width, _
 								 e.Bounds.Height)
-		If e.State = DrawItemState.Selected Then
+		If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
 
 			font = New System.Drawing.Font(tabC.Font, FontStyle.Bold)
 			e.Graphics.DrawString(strTitle, font, Brushes.Black, rec, strFormat)
@@ -2222,6 +2223,8 @@ Partial Public Class frmConfig
 			font = New System.Drawing.Font(tabC.Font, FontStyle.Regular)
 			e.Graphics.DrawString(strTitle, font, Brushes.Black, rec, strFormat)
 		End If
+		font.Dispose()
+		strFormat.Dispose()
 	End Sub
 
 #End Region
@@ -2364,10 +2367,8 @@ Partial Public Class frmConfig
 		Dim value As Single = DirectCast(sender, MyTextBox).Text
 		Dim userIndex As Integer
 		Dim changeFlag As Boolean = False
-		' The three input tabs are added in setupTab after the seven fixed tabs, so tab indices 7,
-		' 8 and 9 map to user inputs 0, 1 and 2. This only holds while the edited box is on the
-		' selected tab when it loses focus. Adding or reordering tabs changes the offset.
-		userIndex = configTabControl.SelectedIndex - 7
+		' The box's own frame tells its user input, whichever tab is selected when it loses focus.
+		userIndex = Array.IndexOf(userFrame, DirectCast(sender, MyTextBox).Parent)
 
 		If setupFlag Then Exit Sub
 
@@ -2407,7 +2408,7 @@ Partial Public Class frmConfig
 		End If
 
 	End Sub
-	Private Sub userEnable_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rpmCheck.CheckedChanged
+	Private Sub userEnable_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim indexI As Integer = DirectCast(sender, CheckBox).Tag
 		If setupFlag Then Exit Sub
 		Dim tempByte As Byte

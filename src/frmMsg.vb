@@ -79,8 +79,8 @@ Public Class frmMsg
     'show buttons according to message type
     Select Case Me.myMessageType
       Case myMsgBoxType.Critical
-        ' Critical plays a sound and then shows the same single Ok button as Ok.
-        System.Media.SystemSounds.Asterisk.Play()
+        ' Critical plays the error sound and then shows the same single Ok button as Ok.
+        System.Media.SystemSounds.Hand.Play()
         myButton(0).Text = "Ok"
         myButton(0).Visible = True
       Case myMsgBoxType.Ok
@@ -116,11 +116,11 @@ Public Class frmMsg
     'position buttons
     Select Case nvisBtn
       Case 1
-        myButton(0).Location = New Point((Me.Width / 2) - (myButton(0).Width / 2), myLabel.Bottom + 10)
+        myButton(0).Location = New Point((Me.ClientSize.Width / 2) - (myButton(0).Width / 2), myLabel.Bottom + 10)
       Case 2
         ' Two buttons sit either side of the centre with a 10 pixel gap: button 0 ends 5 pixels
         ' left of centre and button 1 starts 5 pixels right of it.
-        myButton(0).Location = New Point((Me.Width / 2) - (myButton(0).Width) - 5, myLabel.Bottom + 10)
+        myButton(0).Location = New Point((Me.ClientSize.Width / 2) - (myButton(0).Width) - 5, myLabel.Bottom + 10)
         myButton(1).Location = New Point(Me.myButton(0).Right + 10, myButton(0).Top)
     End Select
 

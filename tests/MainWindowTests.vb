@@ -57,6 +57,56 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub AWheelOnAComboAtItsFirstItemLetsTheNextPickStand()
+        Ui.Run(
+            Sub()
+                startProgram()
+                MainWindow.menuInputConfig.PerformClick()
+                Dim combo As MyComboBox = brateLor.My.MyProject.Forms.frmConfig.controllerCombo
+                Assert.Equal(0, combo.SelectedIndex)
+                ' The wheel turns up over the closed combo, which is already on its first item.
+                GetType(MyComboBox).GetMethod("OnMouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(combo, {New MouseEventArgs(MouseButtons.None, 0, 5, 5, 120)})
+                Application.DoEvents()
+
+                combo.SelectedIndex = 1
+                Assert.Equal(1, combo.SelectedIndex)
+                Assert.Equal(CByte(1), engineData.controllerType)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnInputBoxLeftForAnotherTabIsWrittenToItsOwnInput()
+        Ui.Run(
+            Sub()
+                startProgram()
+                MainWindow.menuInputConfig.PerformClick()
+                Dim tabs As TabControl = brateLor.My.MyProject.Forms.frmConfig.Controls.OfType(Of TabControl)().Single()
+                ' Tab 7 is Input A: its frame holds the Enable box and the Volt 1 box first.
+                tabs.SelectedIndex = 7
+                Dim inputA As Control = tabs.TabPages(7).Controls(0)
+                inputA.Controls.OfType(Of CheckBox)().First().Checked = True
+                Dim volt1 As MyTextBox = inputA.Controls.OfType(Of MyTextBox)().First()
+                ' A click on another tab's header selects that tab, then the edited box loses focus.
+                Dim leaveFor = Sub(tabIndex As Integer)
+                                   tabs.SelectedIndex = tabIndex
+                                   GetType(MyTextBox).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(volt1, {EventArgs.Empty})
+                               End Sub
+
+                volt1.Text = "2.5"
+                leaveFor(8)
+                Assert.Equal(2.5!, engineData.user(0).voltA)
+                Assert.Equal(0!, engineData.user(1).voltA)
+
+                tabs.SelectedIndex = 7
+                volt1.Text = "1.5"
+                leaveFor(0)
+                Assert.Equal(1.5!, engineData.user(0).voltA)
+                resetDefaultData()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub TimerFillsRealTimeDataFromTheController()
         Dim sensors As String = IO.Path.GetTempFileName()
         ' Bytes 2-3 of the sensors frame are the rpm, high byte first: &H0BB8 = 3000.
