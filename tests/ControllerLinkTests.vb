@@ -28,6 +28,21 @@ Public Class ControllerLinkTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Online, with the stand-in's real-time frames read from a sensors file holding lines.
+    ''' </summary>
+    Private Shared Sub OnlineWithSensors(lines As String, steps As Action)
+        Dim sensors As String = Path.GetTempFileName()
+        Try
+            File.WriteAllText(sensors, lines)
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
+            Online(steps)
+        Finally
+            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
+            File.Delete(sensors)
+        End Try
+    End Sub
+
     ''' <summary>engineData with its own copies of the arrays the frames fill.</summary>
     Private Shared Function CopyOf(data As engineDataType) As engineDataType
         Dim copy As engineDataType = data
@@ -191,88 +206,64 @@ Public Class ControllerLinkTests
 
     <Fact>
     Public Sub ReadRealTimeSensorsCalibratesAFrameFromTheSensorsFile()
-        Dim sensors As String = Path.GetTempFileName()
-        Try
-            Dim frame(61) As Byte                                  ' bytes 2-61 of the &H0C answer
-            frame(2) = &H19 : frame(3) = &H64 : frame(4) = 1       ' rpm 6500, valid
-            frame(5) = &H2 : frame(6) = &H71 : frame(7) = 1        ' TPS 625 tenths of a percent, valid
-            frame(8) = &H1 : frame(9) = &H13                       ' TPS sensor 275 hundredths of a volt
-            frame(44) = &H5 : frame(45) = &H68                     ' battery 1384 hundredths of a volt
-            frame(46) = &H1 : frame(47) = &HC4                     ' board sensor 0: 452 tenths of a °C
-            frame(48) = &H1 : frame(49) = &H36                     ' board sensor 1: 310, the cooler
-            File.WriteAllText(sensors, "0C " & String.Join(" ", frame.Skip(2).Select(Function(b) b.ToString("X2"))) & vbLf)
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
-            Online(
-                Sub()
-                    ' Closed 0.50 V, open 4.10 V: the sensor's 2.75 V is (2.75 - 0.50) / (4.10 - 0.50)
-                    ' = 62.5 %, the percent the controller sends (625 tenths).
-                    engineData.tpsClosedVoltage = 50 : engineData.tpsOpenVoltage = 410
-                    Assert.True(readRealTimeSensors())
-                    With realTimeData
-                        ' rpm.cal = raw = &H1964 = 6500.
-                        Assert.Equal(6500.0F, .rpm.cal)
-                        ' tps.cal = ecuUnitsToPercent(&H0271 = 625) = 625 / 10 = 62.5 %.
-                        Assert.Equal(62.5, .tps.cal, 3)
-                        ' batteryVoltage.cal = &H0568 / 100 = 1384 / 100 = 13.84 V.
-                        Assert.Equal(13.84, .batteryVoltage.cal, 3)
-                        ' The hotter board sensor, 0: &H01C4 = 452 -> 45.2 °C -> 45.2 * 9 / 5 + 32
-                        ' = 81.36 + 32 = 113.36 °F, kept in systemTemperature.
-                        Assert.Equal(113.36, .systemTemperature.cal, 2)
-                    End With
-                End Sub)
-        Finally
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
-            File.Delete(sensors)
-        End Try
+        Dim frame(61) As Byte                                  ' bytes 2-61 of the &H0C answer
+        frame(2) = &H19 : frame(3) = &H64 : frame(4) = 1       ' rpm 6500, valid
+        frame(5) = &H2 : frame(6) = &H71 : frame(7) = 1        ' TPS 625 tenths of a percent, valid
+        frame(8) = &H1 : frame(9) = &H13                       ' TPS sensor 275 hundredths of a volt
+        frame(44) = &H5 : frame(45) = &H68                     ' battery 1384 hundredths of a volt
+        frame(46) = &H1 : frame(47) = &HC4                     ' board sensor 0: 452 tenths of a °C
+        frame(48) = &H1 : frame(49) = &H36                     ' board sensor 1: 310, the cooler
+        OnlineWithSensors("0C " & String.Join(" ", frame.Skip(2).Select(Function(b) b.ToString("X2"))) & vbLf,
+            Sub()
+                ' Closed 0.50 V, open 4.10 V: the sensor's 2.75 V is (2.75 - 0.50) / (4.10 - 0.50)
+                ' = 62.5 %, the percent the controller sends (625 tenths).
+                engineData.tpsClosedVoltage = 50 : engineData.tpsOpenVoltage = 410
+                Assert.True(readRealTimeSensors())
+                With realTimeData
+                    ' rpm.cal = raw = &H1964 = 6500.
+                    Assert.Equal(6500.0F, .rpm.cal)
+                    ' tps.cal = ecuUnitsToPercent(&H0271 = 625) = 625 / 10 = 62.5 %.
+                    Assert.Equal(62.5, .tps.cal, 3)
+                    ' batteryVoltage.cal = &H0568 / 100 = 1384 / 100 = 13.84 V.
+                    Assert.Equal(13.84, .batteryVoltage.cal, 3)
+                    ' The hotter board sensor, 0: &H01C4 = 452 -> 45.2 °C -> 45.2 * 9 / 5 + 32
+                    ' = 81.36 + 32 = 113.36 °F, kept in systemTemperature.
+                    Assert.Equal(113.36, .systemTemperature.cal, 2)
+                End With
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ReadRealTimeRepeatsSolenoidZeroInSlotFourForAfrControl()
-        Dim sensors As String = Path.GetTempFileName()
-        Try
-            ' Solenoid 0's block: percent 500 (bytes 2-3), over-current 0, status 2 (armed),
-            ' time 0, value 3000 (bytes 8-9, &H0BB8), where AFR Control's cursor stands.
-            File.WriteAllText(sensors, "0A 01 F4 00 02 00 00 0B B8" & vbLf)
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
-            Online(
-                Sub()
-                    Assert.True(readRealTime())
-                    With realTimeData
-                        Assert.Equal(3000.0F, .solenoidValue(4))
-                        Assert.Equal(50.0F, .solenoidPercent(4).cal)
-                        Assert.Equal(1.0F, .solenoidArm(4).cal)
-                    End With
-                End Sub)
-        Finally
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
-            File.Delete(sensors)
-        End Try
+        ' Solenoid 0's block: percent 500 (bytes 2-3), over-current 0, status 2 (armed),
+        ' time 0, value 3000 (bytes 8-9, &H0BB8), where AFR Control's cursor stands.
+        OnlineWithSensors("0A 01 F4 00 02 00 00 0B B8" & vbLf,
+            Sub()
+                Assert.True(readRealTime())
+                With realTimeData
+                    Assert.Equal(3000.0F, .solenoidValue(4))
+                    Assert.Equal(50.0F, .solenoidPercent(4).cal)
+                    Assert.Equal(1.0F, .solenoidArm(4).cal)
+                End With
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub RealTimeRepliesWithABadSyncLeaveTheDataAsTheyWere()
-        Dim sensors As String = Path.GetTempFileName()
-        Try
-            ' Solenoid 0's value 3000 (bytes 8-9) in the &H0A frame, rpm 3000 (bytes 2-3) in &H0C.
-            File.WriteAllText(sensors, "0A 00 00 00 00 00 00 0B B8" & vbLf & "0C 0B B8 01" & vbLf)
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", sensors)
-            Online(
-                Sub()
-                    Assert.True(readRealTime())
-                    Assert.True(readRealTimeSensors())
-                    ' A reset's "Z" is left unread, so the next reply comes in one byte late:
-                    ' "Z" "P" "E" ..., with neither its header nor its footer in place.
-                    Assert.True(sendEcuData(New Byte() {&H3D}, 1))
-                    Assert.False(readRealTime())
-                    Assert.True(sendEcuData(New Byte() {&H3D}, 1))
-                    Assert.False(readRealTimeSensors())
-                    Assert.Equal(3000.0F, realTimeData.solenoidValue(0))
-                    Assert.Equal(3000.0F, realTimeData.rpm.raw)
-                End Sub)
-        Finally
-            Environment.SetEnvironmentVariable("CONTROLLER_SENSORS", Nothing)
-            File.Delete(sensors)
-        End Try
+        ' Solenoid 0's value 3000 (bytes 8-9) in the &H0A frame, rpm 3000 (bytes 2-3) in &H0C.
+        OnlineWithSensors("0A 00 00 00 00 00 00 0B B8" & vbLf & "0C 0B B8 01" & vbLf,
+            Sub()
+                Assert.True(readRealTime())
+                Assert.True(readRealTimeSensors())
+                ' A reset's "Z" is left unread, so the next reply comes in one byte late:
+                ' "Z" "P" "E" ..., with neither its header nor its footer in place.
+                Assert.True(sendEcuData(New Byte() {&H3D}, 1))
+                Assert.False(readRealTime())
+                Assert.True(sendEcuData(New Byte() {&H3D}, 1))
+                Assert.False(readRealTimeSensors())
+                Assert.Equal(3000.0F, realTimeData.solenoidValue(0))
+                Assert.Equal(3000.0F, realTimeData.rpm.raw)
+            End Sub)
     End Sub
 
     <Fact>
