@@ -69,21 +69,19 @@ Public Class UpdateCommon
     Public LinesCounted As Integer = 0
 
     Public Function GetFileArray(fileDownload As FileDownload) As String()
-        Dim ex As String = String.Empty
+        Dim fileText As String = String.Empty
         Try
-            Dim blah1 = fileDownload.FileRaw
-            Using s As Stream = New MemoryStream(blah1)
-                Dim asd As New StreamReader(s)
-                ex = asd.ReadToEnd()
+            Using s As Stream = New MemoryStream(fileDownload.FileRaw)
+                Dim reader As New StreamReader(s)
+                fileText = reader.ReadToEnd()
             End Using
         Catch e As Exception
             Console.WriteLine("Exception caught in process: {0}", e)
         End Try
 
-        ' Splits on LF or CRLF and drops blank lines. If the read fails, ex is still empty, so an
-        ' empty array is returned.
-        Dim ex2 As String() = ex.Split(New String() {vbLf, vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-        Return ex2
+        ' Splits on LF or CRLF and drops blank lines. If the read fails, fileText is still empty,
+        ' so an empty array is returned.
+        Return fileText.Split(New String() {vbLf, vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     Public Sub CheckForCommandLineArgs()
@@ -221,12 +219,12 @@ Public Class UpdateCommon
                 Debug.Print("SC: E4 Erase Boot Flash")
                 count = 1
                 ' Same opcode as E4 erase flash. As with display erase boot, no reply is read.
-                outputBytes(0) = 7
+                outputBytes(0) = BOOT_COMMAND_E4_ERASE_FLASH
                 hasFrame = False
             Case BOOT_COMMAND_E4_ERASE_FLASH
                 Debug.Print("SC: E4 Erase Flash")
                 count = 1
-                outputBytes(0) = 7
+                outputBytes(0) = BOOT_COMMAND_E4_ERASE_FLASH
             Case BOOT_COMMAND_E4_PROGRAM_FLASH
                 count = CByte(1 + ecuFlashLength)
                 outputBytes(0) = BOOT_COMMAND_E4_PROGRAM_FLASH
@@ -278,11 +276,11 @@ Public Class UpdateCommon
 
         If count > 0 Then
             If sendFrame = False Then
-                Dim crc32 As UShort = CUShort(Calcrc(outputBytes, count))
+                Dim crc As UShort = CUShort(Calcrc(outputBytes, count))
                 ' The CRC covers the command byte and payload before escaping and is appended low
                 ' byte first; both CRC bytes are escaped with the rest.
-                outputBytes(count) = LowByteUI(crc32)
-                outputBytes(count + 1) = HighByteUI(crc32)
+                outputBytes(count) = LowByteUI(crc)
+                outputBytes(count + 1) = HighByteUI(crc)
                 count = CByte(count + 2)
                 Dim byte2 As UShort = 0
                 ' Frame layout is SOH, the escaped body, then EOT. Any body byte equal to SOH, DLE
