@@ -31,12 +31,12 @@ Partial Public Class UpdateBin
         Dim state As New CurrentState
         Dim display As New UpdateDisplay
 
-        If Await display.RunTask(1) Then
-            If Await display.RunTask(2) Then
-                ' Only display modes 68 and 66 erase the flash; any other mode returns True
+        If Await display.RunTask(UpdateDisplay.BUTTON_FIND_DEVICE) Then
+            If Await display.RunTask(UpdateDisplay.BUTTON_GET_DISPLAY_VERSION) Then
+                ' Only display modes OK and BOOT erase the flash; any other mode returns True
                 ' without erasing.
-                If display.displayMode = 68 _
-                    Or display.displayMode = 66 Then
+                If display.displayMode = UpdateDisplay.DISPLAY_MODE_OK _
+                    Or display.displayMode = UpdateDisplay.DISPLAY_MODE_BOOT Then
                     If Await RunTask(BUTTON_SFM_ERASE) Then
                         Await GetSfmStatus()
                         Dim sfmEraseDone As Boolean = False
