@@ -108,7 +108,7 @@ Public Class UpdateDisplay
             Case BUTTON_REBOOT_DISPLAY
                 _return = Await RebootDisplay()
             Case BUTTON_FIND_DEVICE
-                usb.FrmMy2 = My.Forms.frmDownloadBrowseOnly
+                usb.NotificationWindow = My.Forms.frmDownloadBrowseOnly
                 _return = usb.FindTheHid()
             Case BUTTON_GET_DISPLAY_VERSION
                 _return = Await FindTheDisplay()

@@ -10,7 +10,7 @@ Imports System.Runtime.Remoting.Messaging
 Module usb '----------------------------------------------------------------------------------------------------
     ' Module that implement usb communications.
     Private Const MODULE_NAME As String = "USB"
-    Friend FrmMy2 As brateLor.frmDownloadBrowseOnly
+    Friend NotificationWindow As brateLor.frmDownloadBrowseOnly
     Dim MyHid As New Hid()
     Dim MyDeviceManagement As New DeviceManagement
     Private deviceNotificationHandle As IntPtr
@@ -55,8 +55,8 @@ Module usb '--------------------------------------------------------------------
         REM		devices that match the GUID.
         REM		Returns with True if one or more matches are found, False otherwise.
 
-        Dim count19 As Integer = 0
-        Dim count20 As Integer = 0
+        Dim devicesTried As Integer = 0
+        Dim devicesAnswered As Integer = 0
 
         Dim Device As Integer
         If deviceFound = True Then
@@ -65,7 +65,7 @@ Module usb '--------------------------------------------------------------------
             Device = 0
             Do
 
-                count19 += 1
+                devicesTried += 1
 
                 REM			For each device in DevicePathName(), open a handle to the device 
                 REM			with CreateFile().
@@ -86,7 +86,7 @@ Module usb '--------------------------------------------------------------------
                     REM				Ignore devices for which this request fails.
 
                     If (Result = True) Then
-                        count20 += 1
+                        devicesAnswered += 1
 
                         REM					Compare the Vendor and Product IDs to those of the target.
                         If ((MyHid.DeviceAttributes.VendorID = myVendorId) And (MyHid.DeviceAttributes.ProductID = myProductId)) Then
@@ -124,17 +124,15 @@ Module usb '--------------------------------------------------------------------
             REM		Register to receive notifications if the device is removed.
 
             Try
-                If FrmMy2 IsNot Nothing Then                        'The handle to the window to receive notifications.
-                    ' Without FrmMy2 no removal notifications are registered, and Result keeps the
-                    ' True from HidD_GetAttributes.
-                    Result = MyDeviceManagement.RegisterForDeviceNotifications(myDevicePathName, FrmMy2.Handle, hidGuid, deviceNotificationHandle)
+                If NotificationWindow IsNot Nothing Then                        'The handle to the window to receive notifications.
+                    ' Without NotificationWindow no removal notifications are registered, and
+                    ' Result keeps the True from HidD_GetAttributes.
+                    Result = MyDeviceManagement.RegisterForDeviceNotifications(myDevicePathName, NotificationWindow.Handle, hidGuid, deviceNotificationHandle)
 
                 End If
             Catch ex As Exception
                 ' A registration failure is swallowed, and Result keeps its earlier value, so
                 ' setup continues.
-                Dim s = ex.Message
-
             End Try
 
             REM	Get the Device Capabilities.
@@ -238,8 +236,8 @@ Module usb '--------------------------------------------------------------------
     ''' </summary>
     Public Function ExchangeInputAndOutputReports(Optional ByVal doNotWaitForResponse As Boolean = False, Optional ByVal callBack As Boolean = False) As Boolean
 
-        Dim detailData() As Byte
-        Dim detailData2() As Byte
+        Dim inputReport() As Byte
+        Dim outputReport() As Byte
 
 
         REM	Exchange Input and Output reports with the device.
@@ -257,8 +255,8 @@ Module usb '--------------------------------------------------------------------
                 '               only if the device supports this... some devices may not
                 If (MyHid.Capabilities.OutputReportByteLength > 0) Then
                     ' Byte 0 holds the report ID and the payload starts at byte 1.
-                    ReDim detailData2(CInt(MyHid.Capabilities.OutputReportByteLength - 1))
-                    detailData2(0) = 0      'Byte 0 is the report ID. Windows uses this array to determine the Report ID For devices with only one report, set byte 0 to zero.
+                    ReDim outputReport(CInt(MyHid.Capabilities.OutputReportByteLength - 1))
+                    outputReport(0) = 0      'Byte 0 is the report ID. Windows uses this array to determine the Report ID For devices with only one report, set byte 0 to zero.
 
                     '   The first byte of the array is the report ID.
 
@@ -268,19 +266,19 @@ Module usb '--------------------------------------------------------------------
                     ' OutputReportByteLength - 2. For a 65-byte report that is 63, which carries
                     ' 64 payload bytes.
                     For x1 = 0 To frmGlobal.outputBufferLength
-                        detailData2(x1 + 1) = frmGlobal.outputBuffer(x1)
+                        outputReport(x1 + 1) = frmGlobal.outputBuffer(x1)
                     Next
                     REM	Each report that the device can output must contain this number of bytes,
                     REM	including the leading ReportID byte -- even if the last bytes are empty.
 
-                    For x1 = (frmGlobal.outputBufferLength + 2) To UBound(detailData2)
-                        detailData2(x1) = 0
+                    For x1 = (frmGlobal.outputBufferLength + 2) To UBound(outputReport)
+                        outputReport(x1) = 0
                     Next
 
                     REM	Write the report to the device.
 
                     If (fileStreamdevicedata.CanWrite = True) Then
-                        fileStreamdevicedata.Write(detailData2, 0, detailData2.Length)
+                        fileStreamdevicedata.Write(outputReport, 0, outputReport.Length)
 
                         ExchangeInputAndOutputReports = True
                     Else
@@ -314,7 +312,7 @@ Module usb '--------------------------------------------------------------------
                     ' write.
                     ExchangeInputAndOutputReports = False
                     If (MyHid.Capabilities.InputReportByteLength > 0) Then
-                        ReDim detailData(CInt(MyHid.Capabilities.InputReportByteLength - 1))
+                        ReDim inputReport(CInt(MyHid.Capabilities.InputReportByteLength - 1))
 
                         REM	Read a report from the device.
 
@@ -324,37 +322,37 @@ Module usb '--------------------------------------------------------------------
 
                             ' The buffer is also passed as state, so the callback receives the
                             ' same array that the polling loop below inspects.
-                            fileStreamdevicedata.BeginRead(detailData, 0, detailData.Length, AddressOf GetInputReportData, detailData)
+                            fileStreamdevicedata.BeginRead(inputReport, 0, inputReport.Length, AddressOf GetInputReportData, inputReport)
 
                             Dim dataReceivedFlag As Boolean = False
-                            Dim count123 As Integer = 1
+                            Dim passCount As Integer = 1
                             Do
                                 ' Data counts as received once any byte is nonzero and
                                 ' GetInputReportData has cleared waitForDataFlag, so the read has
                                 ' filled the whole report. Otherwise the loop runs all 100,000,000
                                 ' passes. How long that takes depends on CPU speed, not on a time
                                 ' limit.
-                                For Each d As Integer In detailData
+                                For Each d As Integer In inputReport
                                     If d > 0 Then
                                         dataReceivedFlag = True
                                         Exit For
                                     End If
                                 Next
                                 If dataReceivedFlag = True And frmGlobal.waitForDataFlag = False Then Exit Do     'Dont hang around if we already have got the data from the Max6!
-                                count123 += 1
-                            Loop Until count123 > 100000000
+                                passCount += 1
+                            Loop Until passCount > 100000000
                             ' A read that has not ended by the pass limit fails the exchange and
                             ' closes the connection, which ends the pending read.
                             If frmGlobal.waitForDataFlag Then
                                 CloseCommunications()
                                 Return False
                             End If
-                            For x2 = 0 To detailData.Length - 1
-                                inputBuffer(x2) = detailData(x2)            'Copy new data to inputBuffer
+                            For x2 = 0 To inputReport.Length - 1
+                                inputBuffer(x2) = inputReport(x2)            'Copy new data to inputBuffer
                             Next
                             ' This is the last index, not the count. A 65-byte report gives 64,
                             ' with the report ID at inputBuffer(0).
-                            inputBufferLength = detailData.Length - 1           'The length of the input incoming buffer
+                            inputBufferLength = inputReport.Length - 1           'The length of the input incoming buffer
 
                             ExchangeInputAndOutputReports = True
                         Else
