@@ -40,9 +40,8 @@ Public Class MyComboBox
     End Sub
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
         If Not _dropDownFlag Then  'If drop down is open then we want to use the 4 arrow keys
-            ' Key codes 37 to 40 are the arrow keys. All four move forward with Tab, including Up
-            ' and Left.
-            If e.KeyValue = 40 Or e.KeyValue = 38 Or e.KeyValue = 37 Or e.KeyValue = 39 Then    'Arrow key was pressed
+            ' All four arrow keys move forward with Tab, including Up and Left.
+            If e.KeyValue = Keys.Down Or e.KeyValue = Keys.Up Or e.KeyValue = Keys.Left Or e.KeyValue = Keys.Right Then    'Arrow key was pressed
                 e.Handled = True
                 SendKeys.Send("{TAB}")
             Else

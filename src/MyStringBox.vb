@@ -5,7 +5,7 @@ Public Class MyStringBox
     Inherits TextBox
 
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
-        If e.KeyValue = 40 Or e.KeyValue = 38 Then    'Down or Up array key is pressed
+        If e.KeyValue = Keys.Down Or e.KeyValue = Keys.Up Then    'Down or Up array key is pressed
             e.Handled = True
             SendKeys.Send("{TAB}")
         Else

@@ -52,10 +52,10 @@ Public Class MyTextBox
     End Property
 
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
-        ' Down (40) moves to the next control and Up (38) to the previous one.
-        If e.KeyValue = 40 Or e.KeyValue = 38 Then    'Down or Up array key is pressed
+        ' Down moves to the next control and Up to the previous one.
+        If e.KeyValue = Keys.Down Or e.KeyValue = Keys.Up Then    'Down or Up array key is pressed
             e.Handled = True
-            If e.KeyValue = 40 Then
+            If e.KeyValue = Keys.Down Then
                 SendKeys.Send("{TAB}")
             Else
                 SendKeys.Send("+{TAB}")
@@ -87,7 +87,7 @@ Public Class MyTextBox
             ' goes on to the base class.
             If e.KeyChar = Chr(Keys.Escape) Then        'Escape key was pressed (undo)
                 Me.Text = Format(myValue, myFormat)
-            ElseIf e.KeyChar = Chr(13) Then                 'Enter was hit
+            ElseIf e.KeyChar = Chr(Keys.Enter) Then                 'Enter was hit
                 e.Handled = True
                 SendKeys.Send("{TAB}")
             Else
@@ -146,10 +146,7 @@ Public Class MyTextBox
     ''' </summary>
     Public ReadOnly Property IntValue() As Integer
         Get
-            Dim i As Int32
-
-            i = Int32.Parse(Me.Text)
-            Return i
+            Return Int32.Parse(Me.Text)
         End Get
     End Property
 
@@ -160,10 +157,8 @@ Public Class MyTextBox
     Public ReadOnly Property SingleValue() As Decimal
         Get
             Dim d As Single
-            Dim test As Decimal
             d = System.Single.Parse(Me.Text)
-            test = d
-            Return test
+            Return d
         End Get
     End Property
 

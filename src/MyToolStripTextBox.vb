@@ -25,7 +25,7 @@ Public Class MyToolStripTextBox
         Else
             ' Enter moves focus with a simulated Tab instead of being typed. All other rejected
             ' keys are swallowed.
-            If e.KeyChar = Chr(13) Then                 'Enter was hit
+            If e.KeyChar = Chr(Keys.Enter) Then                 'Enter was hit
                 e.Handled = True
                 SendKeys.Send("{TAB}")
             Else
