@@ -28,7 +28,6 @@ Public Class Ftp
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
             ' Make requests to FTP folder and file to checked if FTP home page is running.
-            Dim ProtocolMethod As Protocol = New Protocol(UpdateSettings.FTPBaseURL)
             Dim FtpUrl As String = UpdateSettings.FTPBaseURL
             Dim ManifestFile As String = UpdateSettings.FTPManifestFile
 

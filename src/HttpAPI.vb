@@ -32,9 +32,9 @@ Public Class HttpAPI
             ' A failed connection or a non-success status throws HttpRequestException, which the
             ' handler below turns into a Nothing return.
             response.EnsureSuccessStatusCode()
-            Dim bk = response.Content.ReadAsStringAsync
-            Console.WriteLine(bk)
-            Dim t = JsonConvert.DeserializeObject(Of List(Of FileDownload))(bk.result)
+            Dim body = response.Content.ReadAsStringAsync
+            Console.WriteLine(body)
+            Dim t = JsonConvert.DeserializeObject(Of List(Of FileDownload))(body.Result)
             Return t
         Catch e As HttpRequestException
             Console.WriteLine(vbLf & "Exception Caught.")
@@ -56,8 +56,8 @@ Public Class HttpAPI
             Try
                 Dim response As HttpResponseMessage = client.PostAsJsonAsync(uri, model).GetAwaiter().GetResult()
                 response.EnsureSuccessStatusCode()
-                Dim bk = response.Content.ReadAsStringAsync
-                Dim t = JsonConvert.DeserializeObject(Of Auth)(bk.Result)
+                Dim body = response.Content.ReadAsStringAsync
+                Dim t = JsonConvert.DeserializeObject(Of Auth)(body.Result)
                 frmGlobal.Token = t.Token
 
                 Return t
