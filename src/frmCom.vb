@@ -28,7 +28,7 @@ Module frmCom
 
     Public Sub checkForEcu()
         Dim ack As Boolean
-        outputData(0) = &H68
+        outputData(0) = INPUT_COMMAND_HELLO
         ack = sendReceiveEcuData(outputData, 1, inputData, 16)
     End Sub
     ''' <summary>
@@ -45,7 +45,7 @@ Module frmCom
             If ecuInBootModeFlag Then tempString = "In Boot"
             ' The search runs silently, with no message box and no status bar update.
             If findTheEcu(False, False) And ecuFoundFlag Then
-                outputData(0) = &H68
+                outputData(0) = INPUT_COMMAND_HELLO
                 sendReceiveEcuData(outputData, 1, inputData, 16)
                 If inputData(3) <= 3 Then outString = tempString Else If ecuInBootModeFlag Then outString = tempString Else outString = inputData(3).ToString & "." & inputData(4).ToString & "." & inputData(5).ToString
             Else
@@ -76,7 +76,7 @@ myExit:
             ack = OpenUsbPort()
             If ack Then
                 ecuOnline = True
-                outputData(0) = &H68
+                outputData(0) = INPUT_COMMAND_HELLO
                 ' tempInt receives the reply length. decodeHello uses it to decide whether byte 14
                 ' is present.
                 sendReceiveEcuData(outputData, 1, inputData, 16, tempInt)
@@ -95,7 +95,7 @@ myExit:
                         log.Info("ECU found.")
                         Debug.WriteLine("ecuInBootModeFlag = False")
                         decodeHello(inputData, displayMesssageFlag, tempInt)
-                        outputData(0) = &H69
+                        outputData(0) = INPUT_COMMAND_COMM_VERSION
 
 
                     Else
@@ -343,7 +343,7 @@ myExit:
         ' The boot-sector erase command is sent only while the application is running, never in
         ' boot mode.
         If Not ecuInBootModeFlag Then
-            outputData(0) = &H42
+            outputData(0) = INPUT_COMMAND_ERASE_BOOT_SECTOR
             sendEcuData(outputData, 1)
         End If
     End Sub
@@ -351,12 +351,12 @@ myExit:
     ''' Nothing is read back after this command.
     ''' </summary>
     Public Sub reBoot()
-        outputData(0) = &H52
+        outputData(0) = INPUT_COMMAND_REBOOT
         sendEcuData(outputData, 1)
     End Sub
     Public Function eraseFlash() As Boolean
         eraseFlash = False
-        outputData(0) = &H65
+        outputData(0) = INPUT_COMMAND_ERASE_FLASH
         eraseFlash = sendEcuData(outputData, 1)
         ' This delay runs before the short 50-poll wait for the one-byte reply.
         frmMain.Delay(20)
@@ -364,7 +364,7 @@ myExit:
     End Function
     Public Function writeFlashSetup() As Boolean
         writeFlashSetup = False
-        outputData(0) = &H77
+        outputData(0) = INPUT_COMMAND_WRITE_FLASH_SETUP
         writeFlashSetup = sendEcuData(outputData, 1)
         frmMain.Delay(10)
         If writeFlashSetup Then writeFlashSetup = getEcuData(inputData, 1)
@@ -377,7 +377,7 @@ myExit:
     Public Function resetOverCurrent() As Boolean
         Dim ack As Boolean
         ack = False
-        outputData(0) = &H1E
+        outputData(0) = INPUT_COMMAND_RESET_OVER_CURRENT
         ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         Return ack
     End Function
@@ -388,17 +388,17 @@ myExit:
         If ecuOnline Then
             Select Case index
                 Case 0
-                    outputData(0) = &H14
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_1
                 Case 1
-                    outputData(0) = &H16
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_2
                 Case 2
-                    outputData(0) = &H18
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_3
                 Case 3
-                    outputData(0) = &H32
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_4
                 Case 4
-                    outputData(0) = &H34
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_5
                 Case Else
-                    outputData(0) = &H14
+                    outputData(0) = INPUT_COMMAND_READ_STAGE_1
                     MsgBox("readStage Error")
             End Select
             ' &H80 is 128 bytes, the same frame size writeStage sends.
@@ -465,7 +465,7 @@ myExit:
 
             ' The water/meth frame is 75 bytes: settings at 2–10, zeros at 11–15, arrays from byte
             ' 16, and zeros again from 61 up to the footer.
-            outputData(0) = &H37
+            outputData(0) = INPUT_COMMAND_WRITE_WATER_METH
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 With engineData.waterMethControl
@@ -509,8 +509,8 @@ myExit:
                     inputData(70) = 0
                     inputData(71) = 0
                     inputData(72) = 0
-                    inputData(73) = 69
-                    inputData(74) = 80
+                    inputData(73) = INPUT_COMMAND_SYNC_2
+                    inputData(74) = INPUT_COMMAND_SYNC_1
 
                     ack = sendEcuData(inputData, 75)
                 End With
@@ -526,7 +526,7 @@ myExit:
 
         If ecuOnline Then
 
-            outputData(0) = &H39
+            outputData(0) = INPUT_COMMAND_WRITE_WHEELIE
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 With engineData.wheelieControl
@@ -576,8 +576,8 @@ myExit:
                     inputData(70) = 0
                     inputData(71) = 0
                     inputData(72) = 0
-                    inputData(73) = 69
-                    inputData(74) = 80
+                    inputData(73) = INPUT_COMMAND_SYNC_2
+                    inputData(74) = INPUT_COMMAND_SYNC_1
 
                     ack = sendEcuData(inputData, 75)
                 End With
@@ -593,27 +593,27 @@ myExit:
 
         If ecuOnline Then
 
-            ' Each stage write code is one above its read code in readStage (&H14/&H15 through
-            ' &H34/&H35). An index outside 0–4 shows a message and still sends the stage 0 code.
+            ' Each stage write code is one above its read code in readStage. An index outside 0–4
+            ' shows a message and still sends the stage 0 code.
             Select Case index
                 Case 0
-                    outputData(0) = &H15
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_1
                 Case 1
-                    outputData(0) = &H17
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_2
                 Case 2
-                    outputData(0) = &H19
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_3
                 Case 3
-                    outputData(0) = &H33
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_4
                 Case 4
-                    outputData(0) = &H35
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_5
                 Case Else
-                    outputData(0) = &H15
+                    outputData(0) = INPUT_COMMAND_WRITE_STAGE_1
                     MsgBox("writeStage Error")
             End Select
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             ' The 128-byte frame goes out only after the controller answers the command with "Z".
-            ' The 69 and 80 at the end are the ASCII codes of "E" and "P", the same footer
-            ' checkSync expects on reads.
+            ' It ends with the sync bytes "E" and "P", the same footer checkSync expects on
+            ' reads.
             If ack And inputData(0) = AscW("Z") Then
                 With engineData.stage(index, tuneIndex)
                     inputData(0) = AscW("P")
@@ -674,8 +674,8 @@ myExit:
                     inputData(124) = 0
                     ' Byte 125 carries the tune index. readStage does not read it back.
                     inputData(125) = tuneIndex
-                    inputData(126) = 69
-                    inputData(127) = 80
+                    inputData(126) = INPUT_COMMAND_SYNC_2
+                    inputData(127) = INPUT_COMMAND_SYNC_1
 
                     ack = sendEcuData(inputData, 128)
 
@@ -709,7 +709,7 @@ myExit:
         Dim index As Integer
         If ecuOnline Then
 
-            outputData(0) = &HA
+            outputData(0) = INPUT_COMMAND_READ_REALTIME
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
             If ack Then ack = checkSync(&H40, inputData)
             If ack Then
@@ -781,7 +781,7 @@ myExit:
         If ecuOnline Then
 
 
-            outputData(0) = &HC
+            outputData(0) = INPUT_COMMAND_READ_REALTIME_SENSORS
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
             If ack Then ack = checkSync(&H40, inputData)
             If ack Then
@@ -837,7 +837,7 @@ myExit:
         readRealTime2 = False
         If ecuOnline Then
 
-            outputData(0) = &H20
+            outputData(0) = INPUT_COMMAND_READ_REALTIME_2
             ack = sendReceiveEcuData(outputData, 1, inputData, &H40)
             If ack Then ack = checkSync(&H40, inputData)
             If ack Then
@@ -962,7 +962,7 @@ myExit:
         If ecuOnline Then
 
 
-            outputData(0) = &HE
+            outputData(0) = INPUT_COMMAND_WRITE_CONFIG
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 With engineData
@@ -1060,8 +1060,8 @@ myExit:
                     inputData(85) = 0
                     inputData(86) = 0
                     inputData(87) = 0
-                    inputData(88) = 69
-                    inputData(89) = 80
+                    inputData(88) = INPUT_COMMAND_SYNC_2
+                    inputData(89) = INPUT_COMMAND_SYNC_1
 
                     ack = sendEcuData(inputData, 90)
 
@@ -1080,7 +1080,7 @@ myExit:
         Dim tempBytes(3) As Byte
         If ecuOnline Then
 
-            outputData(0) = &HD
+            outputData(0) = INPUT_COMMAND_READ_CONFIG
             ' The config frame is 90 bytes, the same length writeConfig sends. Bytes 57–58 are not
             ' read.
             ack = sendReceiveEcuData(outputData, 1, inputData, 90)
@@ -1163,7 +1163,7 @@ myExit:
         If ecuOnline Then
 
 
-            outputData(0) = &H1D
+            outputData(0) = INPUT_COMMAND_WRITE_USER
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 With engineData
@@ -1200,8 +1200,8 @@ myExit:
                     Next
 
                     inputData(87) = 0
-                    inputData(88) = 69
-                    inputData(89) = 80
+                    inputData(88) = INPUT_COMMAND_SYNC_2
+                    inputData(89) = INPUT_COMMAND_SYNC_1
 
                     ack = sendEcuData(inputData, 90)
 
@@ -1218,7 +1218,7 @@ myExit:
 
         If ecuOnline Then
 
-            outputData(0) = &H1C
+            outputData(0) = INPUT_COMMAND_READ_USER
             ack = sendReceiveEcuData(outputData, 1, inputData, 90)
             If ecuOnline Then
                 ack = checkSync(90, inputData)
@@ -1276,7 +1276,7 @@ myExit:
             ' two-second limit either way.
             ftStatus = ftDevice.SetTimeouts(10000, 1000)
 
-            outputData(0) = &HB
+            outputData(0) = INPUT_COMMAND_SAVE_DATA
             ack = sendReceiveEcuData(outputData, 1, inputData, 6)
 
 
@@ -1305,20 +1305,19 @@ myExit:
         Return status
     End Function
     ''' <summary>
-    ''' Same six-byte frame as manageTune, sent after the "Z" acknowledgement. 69 and 80 are "E" and
-    ''' "P".
+    ''' Same six-byte frame as manageTune, sent after the "Z" acknowledgement.
     ''' </summary>
     Public Function writeDiagnosticMode(ByVal command As Byte, ByVal state As Byte) As Boolean
         writeDiagnosticMode = False
-        outputData(0) = &H1F
+        outputData(0) = INPUT_COMMAND_DIAGNOSTIC_MODE
         writeDiagnosticMode = sendReceiveEcuData(outputData, 1, inputData, 1)
         If writeDiagnosticMode And inputData(0) = AscW("Z") Then
             outputData(0) = AscW("P")
             outputData(1) = AscW("E")
             outputData(2) = command
             outputData(3) = state
-            outputData(4) = 69
-            outputData(5) = 80
+            outputData(4) = INPUT_COMMAND_SYNC_2
+            outputData(5) = INPUT_COMMAND_SYNC_1
             writeDiagnosticMode = sendEcuData(outputData, 6)
         Else
             writeDiagnosticMode = False
@@ -1333,7 +1332,7 @@ myExit:
         readDataAcqDirectory = False
         If ecuOnline Then
 
-            outputData(0) = &H28
+            outputData(0) = INPUT_COMMAND_READ_DATA_ACQ_DIRECTORY
             ack = sendReceiveEcuData(outputData, 1, inputData, 20)
             If ack Then
                 readDataAcqDirectory = checkSync(20, inputData)
@@ -1353,7 +1352,7 @@ myExit:
 
         If ecuOnline Then
 
-            outputData(0) = &H2D
+            outputData(0) = INPUT_COMMAND_READ_DATA_ACQ_FILE_LIST
             ack = sendReceiveEcuData(outputData, 1, inputData, 260)
             If ack Then
                 readDataAcqFileList = checkSync(260, inputData)
@@ -1377,7 +1376,7 @@ myExit:
     Public Function eraseDataAcq() As Boolean
         Dim ack As Boolean
 
-        outputData(0) = &H2C
+        outputData(0) = INPUT_COMMAND_DATA_ACQ_ERASE
         ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         ' Success only on a "Z" reply. This command, like resetDefaultData, does not check
         ' ecuOnline first.
@@ -1391,7 +1390,7 @@ myExit:
     Public Function resetDefaultData() As Boolean
         Dim ack As Boolean
 
-        outputData(0) = &H3D
+        outputData(0) = INPUT_COMMAND_RESET
         ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         If ack And inputData(0) = AscW("Z") Then
 
@@ -1412,7 +1411,7 @@ myExit:
 
         If ecuOnline Then
 
-            outputData(0) = &H29
+            outputData(0) = INPUT_COMMAND_READ_DATA_ACQ_PAGE
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 outputData(0) = HighByteUI(page)
@@ -1464,7 +1463,7 @@ myExit:
 
         If ecuOnline Then
 
-            outputData(0) = &H29
+            outputData(0) = INPUT_COMMAND_READ_DATA_ACQ_PAGE
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
             If ack And inputData(0) = AscW("Z") Then
                 ' After the "Z" acknowledgement the page number follows high byte first, and the
@@ -1493,7 +1492,7 @@ myExit:
         Dim n As Integer
         readDataAcqHeader = False
         If ecuOnline Then
-            outputData(0) = &H2B
+            outputData(0) = INPUT_COMMAND_READ_DATA_ACQ_HEADER
             ack = sendReceiveEcuData(outputData, 1, inputData, 260)
             If Not ack Then MsgBox("readDataAcqHeader Error")
             If ack Then
@@ -1514,7 +1513,7 @@ myExit:
         Dim i, j As Integer
         If ecuOnline Then
 
-            outputData(0) = &H36
+            outputData(0) = INPUT_COMMAND_READ_WATER_METH
             ack = sendReceiveEcuData(outputData, 1, inputData, 75)
             If ecuOnline Then
                 ' Same 75-byte layout as writeWaterMeth. Only the settings and the two arrays are
@@ -1560,7 +1559,7 @@ myExit:
         Dim i, j As Integer
         If ecuOnline Then
 
-            outputData(0) = &H38
+            outputData(0) = INPUT_COMMAND_READ_WHEELIE
             ack = sendReceiveEcuData(outputData, 1, inputData, 75)
             If ecuOnline Then
                 ack = checkSync(75, inputData)
@@ -1615,7 +1614,7 @@ myExit:
         Dim ack As Boolean
         manageTune = False
         Debug.Print("manageTune " & command & " " & value)
-        outputData(0) = &H3A
+        outputData(0) = INPUT_COMMAND_MANAGE_TUNE
         If ecuOnline Then
             ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         End If
@@ -1640,7 +1639,7 @@ myExit:
         Dim ack As Boolean
         readFramArray = False
 
-        outputData(0) = &H3C
+        outputData(0) = INPUT_COMMAND_READ_FRAM_ARRAY
         ack = sendReceiveEcuData(outputData, 1, inputData, 1)
         If ack And inputData(0) = AscW("Z") Then
 
@@ -1672,7 +1671,7 @@ myExit:
         errCnt = 0
         If ecuOnline Then
 
-            outputData(0) = &H3B
+            outputData(0) = INPUT_COMMAND_TEST
 
             ' Cleared first so leftover bytes from an earlier reply cannot pass the pattern check.
             For i As Integer = 0 To 259
