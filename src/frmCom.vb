@@ -27,9 +27,8 @@ Module frmCom
     Private ReadOnly log As ILog = log4net.LogManager.GetLogger(Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     Public Sub checkForEcu()
-        Dim ack As Boolean
         outputData(0) = INPUT_COMMAND_HELLO
-        ack = sendReceiveEcuData(outputData, 1, inputData, 16)
+        sendReceiveEcuData(outputData, 1, inputData, 16)
     End Sub
     ''' <summary>
     ''' Returns "In Boot" in boot mode, and "N/A" when no controller answers or byte 3 is 3 or less.
@@ -38,18 +37,18 @@ Module frmCom
     ''' </summary>
     Public Function getECUVersion() As String
         Dim outString As String
-        Dim tempString As String
+        Dim noVersionText As String
 
         Try
-            tempString = "N/A"
-            If ecuInBootModeFlag Then tempString = "In Boot"
+            noVersionText = "N/A"
+            If ecuInBootModeFlag Then noVersionText = "In Boot"
             ' The search runs silently, with no message box and no status bar update.
             If findTheEcu(False, False) And ecuFoundFlag Then
                 outputData(0) = INPUT_COMMAND_HELLO
                 sendReceiveEcuData(outputData, 1, inputData, 16)
-                If inputData(3) <= 3 Then outString = tempString Else If ecuInBootModeFlag Then outString = tempString Else outString = inputData(3).ToString & "." & inputData(4).ToString & "." & inputData(5).ToString
+                If inputData(3) <= 3 Then outString = noVersionText Else If ecuInBootModeFlag Then outString = noVersionText Else outString = inputData(3).ToString & "." & inputData(4).ToString & "." & inputData(5).ToString
             Else
-                outString = tempString
+                outString = noVersionText
             End If
 
         Catch ex As Exception
@@ -66,23 +65,22 @@ myExit:
     ''' only when the reply starts with "PE". A third byte of "E" means the application is running;
     ''' anything else means boot mode.
     ''' </summary>
-    Public Function findTheEcu(Optional displayMesssageFlag As Boolean = True, Optional updateStatusBar As Boolean = True) As Boolean
+    Public Function findTheEcu(Optional displayMessageFlag As Boolean = True, Optional updateStatusBar As Boolean = True) As Boolean
         Dim ack As Boolean
         ecuFoundFlag = False
         ecuOnline = False
         ack = False
-        Dim tempInt As UInt16
+        Dim replyLength As UInt16
         If usbDriverLoadedFlag Then
             ack = OpenUsbPort()
             If ack Then
                 ecuOnline = True
                 outputData(0) = INPUT_COMMAND_HELLO
-                ' tempInt receives the reply length. decodeHello uses it to decide whether byte 14
-                ' is present.
-                sendReceiveEcuData(outputData, 1, inputData, 16, tempInt)
+                ' decodeHello uses the reply length to decide whether byte 14 is present.
+                sendReceiveEcuData(outputData, 1, inputData, 16, replyLength)
             Else
                 If usbDriverLoadedFlag Then
-                    If displayMesssageFlag Then frmMain.myMsgBox("Controller Not Found.", myMsgBoxType.Critical)
+                    If displayMessageFlag Then frmMain.myMsgBox("Controller Not Found.", myMsgBoxType.Critical)
                     Return False
                 End If
 
@@ -94,7 +92,7 @@ myExit:
                         ecuInBootModeFlag = False
                         log.Info("ECU found.")
                         Debug.WriteLine("ecuInBootModeFlag = False")
-                        decodeHello(inputData, displayMesssageFlag, tempInt)
+                        decodeHello(inputData, displayMessageFlag, replyLength)
                         outputData(0) = INPUT_COMMAND_COMM_VERSION
 
 
@@ -228,7 +226,7 @@ myExit:
             ' reply are dropped instead of being read as the start of the next reply.
             ftStatus = ftDevice.Read(inData, numBytesAvailable, numBytesRead)
             flushUsbBuffer()
-            If CLng(ftStatus) <> 0 Then
+            If ftStatus <> FTDI.FT_STATUS.FT_OK Then
                 log.Warn("FTDI failed to read requested data from Max6")
             End If
         End If
@@ -375,11 +373,8 @@ myExit:
         ftDevice.Purge(FTDI.FT_PURGE.FT_PURGE_TX)
     End Sub
     Public Function resetOverCurrent() As Boolean
-        Dim ack As Boolean
-        ack = False
         outputData(0) = INPUT_COMMAND_RESET_OVER_CURRENT
-        ack = sendReceiveEcuData(outputData, 1, inputData, 1)
-        Return ack
+        Return sendReceiveEcuData(outputData, 1, inputData, 1)
     End Function
     Public Function readStage(ByVal index As Byte, ByVal tuneIndex As Byte) As comStatus
         Dim ack As Boolean
@@ -688,18 +683,18 @@ myExit:
         Return ack
     End Function
     ''' <summary>
-    ''' num is the full frame length, so the footer sits at num-2 and num-1. For the 128-byte stage
-    ''' frame that is bytes 126 and 127. num must be between 2 and the 512-byte buffer size.
+    ''' The footer sits at frameLength-2 and frameLength-1. For the 128-byte stage frame that is
+    ''' bytes 126 and 127. frameLength must be between 2 and the 512-byte buffer size.
     ''' </summary>
-    Private Function checkSync(num As Integer, data() As Byte) As Boolean
+    Private Function checkSync(frameLength As Integer, data() As Byte) As Boolean
         If data(0) = AscW("P") And data(1) = AscW("E") And
-                data(num - 2) = AscW("E") And data(num - 1) = AscW("P") Then
+                data(frameLength - 2) = AscW("E") And data(frameLength - 1) = AscW("P") Then
             Return True
         Else
             log.[Error]("Data byte returned wrong sync values. Header - Sync1: " & data(0) & _
                         " Sync2: " & data(1) & _
-                        ", Footer - Sync2: " & data(num - 2) & _
-                        " Sync1: " & data(num - 1))
+                        ", Footer - Sync2: " & data(frameLength - 2) & _
+                        " Sync1: " & data(frameLength - 1))
             Return False
         End If
     End Function
@@ -761,7 +756,7 @@ myExit:
                     .dataAcqWrapFlag = inputData(46)
                     .sfmSubSubSector = inputData(47)
                     .dataAcqFileIndex = inputData(48)
-                    .sfmSubSector = CInt(inputData(49) * 256 + inputData(50))
+                    .sfmSubSector = inputData(49) * 256 + inputData(50)
                     .wheeliePercent.raw = SignedIntConversion(inputData(51), inputData(52))
                     .wheelieVolt.raw = SignedIntConversion(inputData(53), inputData(54))
                     .ecuInDebugMode = inputData(58)
@@ -832,7 +827,6 @@ myExit:
 
     End Function
     Public Function readRealTime2() As Boolean
-        Dim tempBytes(3) As Byte
         Dim ack As Boolean
         readRealTime2 = False
         If ecuOnline Then
@@ -941,7 +935,7 @@ myExit:
 
             Next
             ' Slot 4 of the calibrated arrays repeats solenoid 0's data.
-            j = 4
+            j = stageOutputOptions.closedLoop
             i = 0
             .solenoidPercent(j).cal = ecuUnitsToPercent(CShort(.solenoidPercent(i).raw))
             .solenoidValue(j) = .solenoidValue(i)
@@ -1265,7 +1259,7 @@ myExit:
     Public Function saveData() As comStatus
         Dim ack As Boolean
         Dim status As comStatus = comStatus.ok
-        Dim tempInt As UInt16
+        Dim savedCount As UInt16
 
         If ecuOnline Then
 
@@ -1290,8 +1284,8 @@ myExit:
 
                     ' Bytes 2–3 of the 6-byte reply hold an unsigned count that is shown to the
                     ' user.
-                    tempInt = unSignedIntConversion(inputData(2), inputData(3))
-                    frmMain.myMsgBox("Data Saved: " & CStr(tempInt), myMsgBoxType.Ok)
+                    savedCount = unSignedIntConversion(inputData(2), inputData(3))
+                    frmMain.myMsgBox("Data Saved: " & CStr(savedCount), myMsgBoxType.Ok)
                 End If
             Else
                 status = comStatus.timeout
@@ -1667,7 +1661,7 @@ myExit:
     Public Function readTest(ByVal page As UInt16) As Integer
         Dim ack As Boolean
         Dim errCnt As Integer
-        Dim data As Integer
+        Dim expectedByte As Integer
         errCnt = 0
         If ecuOnline Then
 
@@ -1682,13 +1676,13 @@ myExit:
             If ack Then
                 ack = checkSync(260, inputData)
                 If ack Then
-                    data = 0
+                    expectedByte = 0
                     For j As Integer = 2 To 257
-                        If inputData(j) <> data Then
-                            Debug.Print("err " & CStr(j) & " " & CStr(data))
+                        If inputData(j) <> expectedByte Then
+                            Debug.Print("err " & CStr(j) & " " & CStr(expectedByte))
                             errCnt += 1
                         End If
-                        data += 1
+                        expectedByte += 1
                     Next
                 Else
                     Debug.Print("readDataAcqPage: error sync")
