@@ -1155,15 +1155,15 @@ Partial Public Class frmConfig
 	End Sub
 #End Region
 
-#Region "frmStage form events"
-	Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+#Region "frmConfig form events"
+	Private Sub frmConfig_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
 		' This form is window 6 in windowWithFocus. Deactivate sets the value back to 0.
 		frmGlobal.windowWithFocus = windowNumber
 	End Sub
-	Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
+	Private Sub frmConfig_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
 		frmGlobal.windowWithFocus = 0
 	End Sub
-	Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+	Private Sub frmConfig_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 		' open is cleared only when the user closes the window. Other close reasons leave the
 		' saved open state unchanged.
 		If e.CloseReason = CloseReason.UserClosing Then
@@ -1205,7 +1205,7 @@ Partial Public Class frmConfig
 		moveForm()
 	End Sub
 
-	Private Sub frmStage_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
+	Private Sub frmConfig_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
 		SaveFormPosition()
 		Refresh()
 	End Sub

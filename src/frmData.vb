@@ -596,15 +596,15 @@ Public Class frmData
     ''' <summary>
     ''' 7 matches windowNumber.
     ''' </summary>
-    Private Sub frmStage_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
+    Private Sub frmData_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
         windowWithFocus = 7
     End Sub
-    Private Sub frmStage_Deactivate(sender As Object, e As EventArgs) Handles MyBase.Deactivate
+    Private Sub frmData_Deactivate(sender As Object, e As EventArgs) Handles MyBase.Deactivate
         windowWithFocus = 0
     End Sub
 
 
-    Private Sub frmStage_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmData_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' The open flag is cleared only when the user closes the window, so windows closed by
         ' shutdown reopen next time.
         If e.CloseReason = CloseReason.UserClosing Then
@@ -649,7 +649,7 @@ Public Class frmData
         moveForm()
 
     End Sub
-    Private Sub frmStage_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
+    Private Sub frmData_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
         SaveFormPosition()
         Me.Refresh()
     End Sub

@@ -108,11 +108,11 @@ Public Class frmWaterMethControl
     End Sub
 
 
-    Private Sub frmStage_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
+    Private Sub frmWaterMethControl_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
         frmGlobal.windowWithFocus = 10
     End Sub
 
-    Private Sub frmStage_Deactivate(sender As Object, e As EventArgs) Handles MyBase.Deactivate
+    Private Sub frmWaterMethControl_Deactivate(sender As Object, e As EventArgs) Handles MyBase.Deactivate
         frmGlobal.windowWithFocus = 0
     End Sub
 
@@ -120,7 +120,7 @@ Public Class frmWaterMethControl
     ''' Only a close by the user marks the window as not open; the window state is saved on any
     ''' close.
     ''' </summary>
-    Private Sub frmStage_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmWaterMethControl_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         If (e.CloseReason = CloseReason.UserClosing) Then
             frmGlobal.saveWindow(windowNumber).open = False
         End If
@@ -320,14 +320,14 @@ Public Class frmWaterMethControl
     ' routines for the graphic plots
     ' **************************************************************
 
-    Private Sub frmStage_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmWaterMethControl_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Until this is cleared, Paint, Resize, moveForm and the edit handlers do nothing.
         setupFlag = True
         setupForm()
         setupTabStops()
         setupFlag = False
     End Sub
-    Private Sub frmStage_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub frmWaterMethControl_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
         movePointFlag = False
         If frmGlobal.engineData.waterMethControl.enable = 0 Then Exit Sub
         With graphData
@@ -343,7 +343,7 @@ Public Class frmWaterMethControl
         End With
         Me.Refresh()
     End Sub
-    Private Sub frmStage_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
+    Private Sub frmWaterMethControl_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
         If frmGlobal.engineData.waterMethControl.enable = 0 Then Exit Sub
         If movePointFlag Then
             Dim t1 As Single
@@ -383,7 +383,7 @@ Public Class frmWaterMethControl
         updateInfoLabel(hoverFlag)
     End Sub
 
-    Private Sub frmStage_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
+    Private Sub frmWaterMethControl_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
         ' The controller is written once on release rather than on every mouse move.
         If newDataFlag Then
             newDataFlag = False
@@ -393,18 +393,18 @@ Public Class frmWaterMethControl
         Me.Refresh()
     End Sub
 
-    Private Sub frmStage_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmWaterMethControl_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         If setupFlag Then Exit Sub
         DrawGraph(e.Graphics)
     End Sub
 
-    Private Sub frmStage_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
+    Private Sub frmWaterMethControl_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
         If setupFlag Then Exit Sub
         ScalePlot()
         Me.Refresh()
     End Sub
 
-    Private Sub frmStage_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.ResizeEnd
+    Private Sub frmWaterMethControl_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.ResizeEnd
         SaveFormPosition()
         Me.Refresh()
     End Sub

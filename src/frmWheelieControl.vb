@@ -91,17 +91,17 @@ Public Class frmWheelieControl
         rampFrame.Text = "Angle based Control  "
         undoClear()
     End Sub
-    Private Sub frmStage_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmWheelieControl_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         windowWithFocus = 13
     End Sub
-    Private Sub frmStage_Deactivate(sender As Object, e As EventArgs) Handles Me.Deactivate
+    Private Sub frmWheelieControl_Deactivate(sender As Object, e As EventArgs) Handles Me.Deactivate
         windowWithFocus = 0
     End Sub
     ''' <summary>
     ''' Only a close by the user marks the window as closed in saveWindow. While overrideDisposeFlag
     ''' is set, the form is hidden instead of disposed, so this instance can be shown again.
     ''' </summary>
-    Private Sub frmStage_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmWheelieControl_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             saveWindow(windowNumber).open = False
         End If
@@ -377,7 +377,7 @@ Public Class frmWheelieControl
             saveWindow(windowNumber).height = Me.Height
         End If
     End Sub
-    Private Sub frmStage_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmWheelieControl_Load(sender As Object, e As EventArgs) Handles Me.Load
         setupFlag = True
         setupForm()
         setupTabStops()
@@ -386,7 +386,7 @@ Public Class frmWheelieControl
     ''' <summary>
     ''' Points can only be picked while the feature is enabled.
     ''' </summary>
-    Private Sub frmStage_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub frmWheelieControl_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         movePointFlag = False
         If engineData.wheelieControl.enable = 0 Then
             Exit Sub
@@ -404,7 +404,7 @@ Public Class frmWheelieControl
         End With
         Me.Refresh()
     End Sub
-    Private Sub frmStage_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
+    Private Sub frmWheelieControl_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
 
         If engineData.wheelieControl.enable = 0 Then
             Exit Sub
@@ -454,7 +454,7 @@ Public Class frmWheelieControl
 
         updateInfoLabel(hoverFlag)
     End Sub
-    Private Sub frmStage_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
+    Private Sub frmWheelieControl_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
         ' During a drag, each move only changes engineData. The controller is written once, when
         ' the button is released.
         If newDataFlag Then
@@ -465,18 +465,18 @@ Public Class frmWheelieControl
         movePointFlag = False
         Me.Refresh()
     End Sub
-    Private Sub frmStage_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub frmWheelieControl_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         If Not setupFlag Then
             DrawGraph(e.Graphics)
         End If
     End Sub
-    Private Sub frmStage_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmWheelieControl_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If Not setupFlag Then
             ScalePlot()
             Me.Refresh()
         End If
     End Sub
-    Private Sub frmStage_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
+    Private Sub frmWheelieControl_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
         SaveFormPosition()
         Me.Refresh()
     End Sub
