@@ -307,7 +307,7 @@ Partial Public Class frmConfig
 		speedLabel(6).Text = frmGlobal.realTimeData.speed.unitStr
 		' A speedUnits value of 0 shows the caption per mile and any other value shows per
 		' kilometre. The value is held in speedPulsesPerMileLong in both cases.
-		If frmGlobal.engineData.speedUnits = 0 Then
+		If frmGlobal.engineData.speedUnits = speedUnitsOptions.mph Then
 			speedLabel(0).Text = "Pulses per mile"
 		Else
 			speedLabel(0).Text = "Pulses per kilometer"
@@ -880,9 +880,9 @@ Partial Public Class frmConfig
 		Dim min As Single
 		Dim formatString As String
 
-		' mapUnitsType 1 uses one decimal and a range of -104 to 2068. Any other type uses two
-		' decimals and -15 to 300. Only boxes 0 to 3 are set here, since box 4 is a time.
-		If frmGlobal.engineData.mapUnitsType = 1 Then
+		' kPa uses one decimal and a range of -104 to 2068. Any other type uses two decimals and
+		' -15 to 300. Only boxes 0 to 3 are set here, since box 4 is a time.
+		If frmGlobal.engineData.mapUnitsType = pressureTypes.kPa Then
 			formatString = "F1"
 			max = 2068
 			min = -104
@@ -909,9 +909,9 @@ Partial Public Class frmConfig
 		Dim formatString As String
 
 		formatString = "F0"
-		' pressureUnitsType 1 allows up to 30000 and any other type up to 4361. All use whole
-		' numbers, and box 4 is a time, so it is left alone.
-		If frmGlobal.engineData.pressureUnitsType = 1 Then
+		' kPa allows up to 30000 and any other type up to 4361. All use whole numbers, and box 4
+		' is a time, so it is left alone.
+		If frmGlobal.engineData.pressureUnitsType = pressureTypes.kPa Then
 
 			max = 30000
 			min = 0
@@ -967,7 +967,6 @@ Partial Public Class frmConfig
         ' finished.
         If setupFlag Then Exit Sub
 
-        Dim textOffset As Single
         Dim fontHeightCorrection As Single
 
         ' Half the height difference centres a control on its label. With the designer sizes, a
@@ -1786,7 +1785,7 @@ Partial Public Class frmConfig
 		End Select
 
 		Dim tempSingle As Single
-		If frmGlobal.engineData.lambdaUnitsType = 0 Then
+		If frmGlobal.engineData.lambdaUnitsType = lambdaUnitsOptions.lambda Then
 			tempSingle = frmGlobal.engineData.lambdaRangeHigh / multFactor
 			frmGlobal.engineData.lambdaRangeHigh = tempSingle
 			tempSingle = frmGlobal.engineData.lambdaRangeLow / multFactor
@@ -1854,7 +1853,7 @@ Partial Public Class frmConfig
 		' The two factors are reciprocals: 1.4503825 * 0.68947333 is about 1.0. Switching units
 		' and back returns close to the original numbers, apart from rounding when each product is
 		' stored.
-		If frmGlobal.engineData.mapUnitsType = 0 Then 'present units
+		If frmGlobal.engineData.mapUnitsType = pressureTypes.psi Then 'present units
 			multFactor = 1.4503825
 		Else
 			multFactor = 0.68947333
@@ -1900,7 +1899,7 @@ Partial Public Class frmConfig
 		Dim multFactor As Single
 		' These factors are also reciprocals: 0.14503825 * 6.8947334 is about 1.0. A round trip
 		' through both unit types returns close to the starting values.
-		If frmGlobal.engineData.pressureUnitsType = 0 Then 'present units
+		If frmGlobal.engineData.pressureUnitsType = pressureTypes.psi Then 'present units
 			multFactor = 0.14503825
 		Else
 			multFactor = 6.8947334
@@ -2003,9 +2002,7 @@ Partial Public Class frmConfig
 	''' selected in the combo. rpmMult must lie within the bounds of the master array.
 	''' </summary>
 	Private Sub pickRpmMultIndex()
-		Dim arrayValue As String
-		arrayValue = frmGlobal.rpmMultArrayMaster(frmGlobal.engineData.rpmMult)
-		rpmMultCombo.SelectedItem = arrayValue
+		rpmMultCombo.SelectedItem = frmGlobal.rpmMultArrayMaster(frmGlobal.engineData.rpmMult)
 
 	End Sub
 	''' <summary>
@@ -2042,9 +2039,7 @@ Partial Public Class frmConfig
 	''' </summary>
 	Private Sub pickLambdaFuelTypeIndex()
 
-		Dim arrayValue As String
-		arrayValue = frmGlobal.lambdaFuelTypeArrayMaster(frmGlobal.engineData.lambdaFuelType)
-		lambdaFuelTypeCombo.SelectedItem = arrayValue
+		lambdaFuelTypeCombo.SelectedItem = frmGlobal.lambdaFuelTypeArrayMaster(frmGlobal.engineData.lambdaFuelType)
 
 	End Sub
 
@@ -2339,18 +2334,18 @@ Partial Public Class frmConfig
 #Region "user inputs"
 
 	Private Sub userNameText_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
-		Dim f As String
-		Dim indexI As Integer = DirectCast(sender, MyStringBox).Tag
+		Dim newName As String
+		Dim userIndex As Integer = DirectCast(sender, MyStringBox).Tag
 
 		If setupFlag Then Exit Sub
 
 		' The name is trimmed or padded to 8 characters before the comparison, so padding alone
 		' never causes a write.
-		f = frmGlobal.trimAndPad(userNameText(indexI).Text, 8)
+		newName = frmGlobal.trimAndPad(userNameText(userIndex).Text, 8)
 
-		With frmGlobal.engineData.user(indexI)
-			If (.name <> f) Then
-				.name = f
+		With frmGlobal.engineData.user(userIndex)
+			If (.name <> newName) Then
+				.name = newName
 				' name and nameArray are updated together before writeUser.
 				.nameArray = frmGlobal.StringToByteArray(.name)
 				loadData()
@@ -2409,17 +2404,17 @@ Partial Public Class frmConfig
 
 	End Sub
 	Private Sub userEnable_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-		Dim indexI As Integer = DirectCast(sender, CheckBox).Tag
+		Dim userIndex As Integer = DirectCast(sender, CheckBox).Tag
 		If setupFlag Then Exit Sub
 		Dim tempByte As Byte
-		If userEnable(indexI).Checked Then
+		If userEnable(userIndex).Checked Then
 			tempByte = 1
 		Else
 			tempByte = 0
 		End If
 		' A user input enable change is sent with writeUser, not writeConfig.
-		If tempByte <> frmGlobal.engineData.user(indexI).enable Then
-			frmGlobal.engineData.user(indexI).enable = tempByte
+		If tempByte <> frmGlobal.engineData.user(userIndex).enable Then
+			frmGlobal.engineData.user(userIndex).enable = tempByte
 			com.writeUser()
 		End If
 		setupEnables()

@@ -10,7 +10,7 @@ Public Class frmSpeed
 
     Private Sub frmSpeed_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         startedFlag = False
-        If engineData.speedUnits = 0 Then
+        If engineData.speedUnits = speedUnitsOptions.mph Then
             instructionLabel.Text = "Press Start, drive exactly one mile, then press Stop."
         Else
             instructionLabel.Text = "Press Start, drive exactly one kilometer, then press Stop."
