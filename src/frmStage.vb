@@ -51,10 +51,10 @@ Public Class frmStage
 
         ' One slot per point of the stage's curve, which is also enough for the 11 horizontal grid
         ' lines (yGridNum + 1). The cursor arrays hold the two ends of the cursor line.
-        Dim j As Byte = UBound(engineData.stage(myIndex, 0).percentArray)
+        Dim ub As Byte = UBound(engineData.stage(myIndex, 0).percentArray)
         With graphData                              ' allocate 2d arrays for plot data
-            ReDim .xData(j), .yData(j), .xRaw(j), .yRaw(j)
-            ReDim .xGrid(j), .xGridRaw(j), .yGrid(j), .yGridRaw(j)
+            ReDim .xData(ub), .yData(ub), .xRaw(ub), .yRaw(ub)
+            ReDim .xGrid(ub), .xGridRaw(ub), .yGrid(ub), .yGridRaw(ub)
             ReDim .xCursor(1), .xCursorRaw(1), .yCursor(1), .yCursorRaw(1)
         End With
 
@@ -1195,7 +1195,7 @@ Public Class frmStage
         If flag = True Then
             ' Only outputs 1 and 2 and the AFR stage can conflict. Outputs 3 and 4 are never
             ' checked.
-            If myIndex = 0 Or myIndex = 1 Or myIndex = 4 Then
+            If myIndex = stageOutputOptions.output1 Or myIndex = stageOutputOptions.output2 Or myIndex = stageOutputOptions.closedLoop Then
 
                 checkForOtherStages()                           ' check for a conflict
                 If okToUseThisStageFlag = False Then                      ' We can't use a different stage if a conflict exists
@@ -1242,17 +1242,17 @@ Public Class frmStage
     ''' </summary>
     Private Sub computeRamp()        ' fill in the ramp array data
         Dim numDat As Integer
-        Dim deltaType As Int16
+        Dim wholeStep As Int16
         Dim delta As Single
 
         With engineData.stage(myIndex, engineData.tuneIndex)
 
             numDat = UBound(.rampArray)
             delta = (.rampEnd - .rampStart) / numDat
-            deltaType = CInt(delta)
-            If deltaType < 1 Then deltaType = 1          ' don't be smaller than 1
+            wholeStep = CInt(delta)
+            If wholeStep < 1 Then wholeStep = 1          ' don't be smaller than 1
             For i = 0 To numDat
-                delta = deltaType * i
+                delta = wholeStep * i
                 .rampArray(i) = CInt(.rampStart + delta)
             Next
             .rampEnd = .rampArray(UBound(.rampArray))
@@ -1285,22 +1285,22 @@ Public Class frmStage
 
     Private Sub rampTextLostFocus(sender As Object, e As EventArgs)
 
-        Dim e1 As MyTextBox = sender
-        Dim i As Integer = e1.Tag
-        Dim temp As Single = e1.myValue
+        Dim box As MyTextBox = sender
+        Dim i As Integer = box.Tag
+        Dim typedValue As Single = box.myValue
 
         If setupFlag = True Then Return
         Dim changeFlag As Boolean = False
 
         Dim valEcu As Int16
-        Dim valth As Single
+        Dim newValue As Single
 
         With engineData.stage(myIndex, engineData.tuneIndex)
             Select Case i
                 Case 0
 
-                    valth = temp
-                    valEcu = percentToEcuUnits(valth)
+                    newValue = typedValue
+                    valEcu = percentToEcuUnits(newValue)
                     If .percentStart <> valEcu Then
                         .percentStart = valEcu
                         .percentArray(0) = valEcu
@@ -1310,8 +1310,8 @@ Public Class frmStage
 
 
                 Case 1
-                    valth = temp
-                    valEcu = percentToEcuUnits(valth)
+                    newValue = typedValue
+                    valEcu = percentToEcuUnits(newValue)
                     If .percentEnd <> valEcu Then
                         .percentEnd = valEcu
                         .percentArray(UBound(.percentArray)) = valEcu
@@ -1322,9 +1322,9 @@ Public Class frmStage
                     ' Snap to the nearest multiple of rampStep before converting. CInt rounds
                     ' halves to even. With the RPM step of 100, 1234 and 1250 both become 1200,
                     ' while 1350 becomes 1400.
-                    valth = CInt(temp / rampStep) * rampStep
-                    Debug.Print(rampStep & " " & temp & " " & valth)
-                    valEcu = rampToEcuUnits(valth)
+                    newValue = CInt(typedValue / rampStep) * rampStep
+                    Debug.Print(rampStep & " " & typedValue & " " & newValue)
+                    valEcu = rampToEcuUnits(newValue)
                     If valEcu < .rampEnd Then
                         If .rampStart <> valEcu Then
                             .rampStart = valEcu
@@ -1333,7 +1333,7 @@ Public Class frmStage
                         Else
                             ' The stored value already matches but the typed one was snapped. Flag
                             ' a change so loadData rewrites the box with the snapped value.
-                            If valth <> temp Then changeFlag = True
+                            If newValue <> typedValue Then changeFlag = True
                         End If
                     Else
                         ' Start must stay strictly below end in ECU units so computeRamp gets a
@@ -1345,16 +1345,16 @@ Public Class frmStage
 
 
                 Case 3
-                    Debug.Print(rampStep & " " & temp & " " & valth)
-                    valth = CInt(temp / rampStep) * rampStep
-                    valEcu = rampToEcuUnits(valth)
+                    Debug.Print(rampStep & " " & typedValue & " " & newValue)
+                    newValue = CInt(typedValue / rampStep) * rampStep
+                    valEcu = rampToEcuUnits(newValue)
                     If valEcu > .rampStart Then
                         If .rampEnd <> valEcu Then
                             .rampEnd = valEcu
                             computeRamp()
                             changeFlag = True
                         Else
-                            If valth <> temp Then changeFlag = True
+                            If newValue <> typedValue Then changeFlag = True
                         End If
                     Else
                         ' Rejected like the start case; loadData restores the stored end in the
@@ -1556,8 +1556,8 @@ Public Class frmStage
     Private Sub firstGearTextLostFocus(sender As Object, e As EventArgs)
 
 
-        Dim e1 As MyTextBox = sender
-        Dim i As Integer = e1.Tag
+        Dim box As MyTextBox = sender
+        Dim i As Integer = box.Tag
         If setupFlag = True Then Return
         ' RPM is stored unconverted. The 20000 upper limit fits in Int16, whose maximum is 32767.
         Dim ecuVal As Int16 = CInt(firstGearText(i).myValue)

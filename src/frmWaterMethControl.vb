@@ -249,10 +249,10 @@ Public Class frmWaterMethControl
         Dim name As String
         With frmGlobal.engineData.waterMethControl
             Select Case frmGlobal.engineData.mapUnitsType
-                Case 1
+                Case pressureTypes.kPa
                     rampUnits = "kPa"
                     rampFormat = "F1"
-                Case 0
+                Case pressureTypes.psi
                     rampUnits = "psi"
                     rampFormat = "F2"
                 Case Else
@@ -277,10 +277,6 @@ Public Class frmWaterMethControl
     Private Sub moveForm()
 
         ' MAP
-        Dim sp As Single
-        Dim sm As Single
-        sp = 20
-        sm = 30
         If setupFlag Then Exit Sub
         stageEnable.Location = New Point(20, 10)
         errorLabel.Location = New Point(stageEnable.Right + 10, 10)
@@ -289,10 +285,10 @@ Public Class frmWaterMethControl
 
         ' Offset that centres each text box vertically on its label; rows are the text box height
         ' plus 10 pixels apart.
-        Dim error1 As Single = (rampLabel(0).Height - rampText(0).Height) / 2
+        Dim delta As Single = (rampLabel(0).Height - rampText(0).Height) / 2
         For i As Integer = 0 To 3
             rampLabel(i).Location = New Point(10, 20 + i * (rampText(i).Height + 10))
-            rampText(i).Location = New Point(100, rampLabel(i).Top + error1)
+            rampText(i).Location = New Point(100, rampLabel(i).Top + delta)
         Next
         For i As Integer = 4 To 7
             rampLabel(i).Location = New Point(rampText(i - 4).Right + 10, rampLabel(i - 4).Top)
@@ -346,24 +342,24 @@ Public Class frmWaterMethControl
     Private Sub frmWaterMethControl_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
         If frmGlobal.engineData.waterMethControl.enable = 0 Then Exit Sub
         If movePointFlag Then
-            Dim t1 As Single
+            Dim ecuVal As Single
             With graphData
                 .yData(movePointIndex) = e.Y
                 ' Inverse of the y mapping in ScalePlot, turning screen Y back into ECU units.
                 ' With windowTop 240 and windowHeight 180, Y 330 is halfway and gives yMin plus
                 ' half of (yMax - yMin).
-                t1 = (.windowTop + .windowHeight - e.Y) * (.yMax - .yMin) / .windowHeight + .yMin
+                ecuVal = (.windowTop + .windowHeight - e.Y) * (.yMax - .yMin) / .windowHeight + .yMin
                 'limit T to float value 0 to 1000
-                If t1 > 1000 Then t1 = 1000
-                If t1 < 0 Then t1 = 0
-                frmGlobal.engineData.waterMethControl.percentArray(movePointIndex) = t1
+                If ecuVal > 1000 Then ecuVal = 1000
+                If ecuVal < 0 Then ecuVal = 0
+                frmGlobal.engineData.waterMethControl.percentArray(movePointIndex) = ecuVal
                 newDataFlag = True
                 'adjust to and froms
                 If movePointIndex = UBound(frmGlobal.engineData.waterMethControl.percentArray) Then
-                    frmGlobal.engineData.waterMethControl.percentEnd = t1
+                    frmGlobal.engineData.waterMethControl.percentEnd = ecuVal
                 End If
                 If movePointIndex = 0 Then
-                    frmGlobal.engineData.waterMethControl.percentStart = t1
+                    frmGlobal.engineData.waterMethControl.percentStart = ecuVal
                 End If
                 ' loadData rebuilds yData from the clamped value, so the point stops at the limit
                 ' instead of following the mouse past it.
@@ -627,14 +623,14 @@ Public Class frmWaterMethControl
     Private Sub leftPanel_Paint(sender As Object, e As PaintEventArgs) Handles leftPanel.Paint
         ' y-axis
         ' MAP
-        Dim w As String = "Percent (%)"
-        Dim vertSize As SizeF = e.Graphics.MeasureString(w, Me.Font)
+        Dim msg As String = "Percent (%)"
+        Dim vertSize As SizeF = e.Graphics.MeasureString(msg, Me.Font)
         Dim x1 As Single = leftPanel.Right - vertSize.Height - 20
         If x1 < 0 Then x1 = 0
         Dim y1 As Single = leftPanel.Height / 2 + vertSize.Width / 2
         e.Graphics.TranslateTransform(x1, y1)
         e.Graphics.RotateTransform(-90)
-        e.Graphics.DrawString(w, Me.Font, Brushes.Black, 0, 0)
+        e.Graphics.DrawString(msg, Me.Font, Brushes.Black, 0, 0)
         e.Graphics.RotateTransform(90)
         e.Graphics.TranslateTransform(-x1, -y1)
     End Sub
@@ -676,30 +672,30 @@ Public Class frmWaterMethControl
     Private Sub computeRamp()
         Dim ndiv As Integer
         Dim rampDiv As Int16
-        Dim x1 As Single
+        Dim delta As Single
         With frmGlobal.engineData.waterMethControl
             ndiv = UBound(.rampArray)
-            x1 = (.rampEnd - .rampStart) / ndiv
-            rampDiv = CInt(x1)
+            delta = (.rampEnd - .rampStart) / ndiv
+            rampDiv = CInt(delta)
             ' A step of at least 1 keeps the ramp strictly ascending even when rampEnd is not
             ' above rampStart, so xMax always ends up above xMin.
             If rampDiv < 1 Then rampDiv = 1
             For i As Integer = 0 To ndiv
-                x1 = rampDiv * i
-                .rampArray(i) = .rampStart + x1
+                delta = rampDiv * i
+                .rampArray(i) = .rampStart + delta
             Next
             .rampEnd = .rampArray(UBound(.rampArray))
         End With
     End Sub
     Private Sub ResetButton_Click(sender As Object, e As EventArgs) Handles ResetButton.Click
         Dim ndiv As Integer
-        Dim x1 As Single
+        Dim delta As Single
         With frmGlobal.engineData.waterMethControl
             undoSave()
             ndiv = UBound(.percentArray)
             For i As Integer = 0 To ndiv
-                x1 = (.percentEnd - .percentStart) / ndiv * i
-                .percentArray(i) = .percentStart + x1
+                delta = (.percentEnd - .percentStart) / ndiv * i
+                .percentArray(i) = .percentStart + delta
             Next
             loadData()
             writeWaterMeth()
@@ -715,33 +711,33 @@ Public Class frmWaterMethControl
         Dim data As Single = CType(sender, MyTextBox).myValue
         If setupFlag Then Exit Sub
         Dim flag As Boolean = False
-        Dim x As Int16
+        Dim ecuVal As Int16
         With frmGlobal.engineData.waterMethControl
             Select Case index
                 Case 0
-                    x = frmGlobal.percentToEcuUnits(data)
-                    If .percentStart = x Then Exit Sub
-                    .percentStart = x
-                    .percentArray(0) = x
+                    ecuVal = frmGlobal.percentToEcuUnits(data)
+                    If .percentStart = ecuVal Then Exit Sub
+                    .percentStart = ecuVal
+                    .percentArray(0) = ecuVal
                     flag = True
                 Case 1
-                    x = frmGlobal.percentToEcuUnits(data)
-                    If .percentEnd = x Then Exit Sub
-                    .percentEnd = x
-                    .percentArray(UBound(.percentArray)) = x
+                    ecuVal = frmGlobal.percentToEcuUnits(data)
+                    If .percentEnd = ecuVal Then Exit Sub
+                    .percentEnd = ecuVal
+                    .percentArray(UBound(.percentArray)) = ecuVal
                     flag = True
                 Case 2
-                    x = rampToEcuUnits(data)
-                    If .rampStart = x Then Exit Sub
-                    .rampStart = x
+                    ecuVal = rampToEcuUnits(data)
+                    If .rampStart = ecuVal Then Exit Sub
+                    .rampStart = ecuVal
                     ' Changing either pressure limit respaces every ramp point, and rampEnd may
                     ' shift onto a whole step.
                     computeRamp()
                     flag = True
                 Case 3
-                    x = rampToEcuUnits(data)
-                    If .rampEnd = x Then Exit Sub
-                    .rampEnd = x
+                    ecuVal = rampToEcuUnits(data)
+                    If .rampEnd = ecuVal Then Exit Sub
+                    .rampEnd = ecuVal
                     computeRamp()
                     flag = True
             End Select
@@ -762,12 +758,12 @@ Public Class frmWaterMethControl
     End Function
     Private Sub SmoothButton_Click(sender As Object, e As EventArgs) Handles SmoothButton.Click
         Dim size As Int16 = UBound(frmGlobal.engineData.waterMethControl.percentArray)
-        Dim x(size) As Int16
+        Dim myCopy(size) As Int16
         undoSave()
         ' Copy first so every point is averaged from unsmoothed neighbours rather than ones
         ' already changed in this pass.
         For i As Integer = 0 To size
-            x(i) = frmGlobal.engineData.waterMethControl.percentArray(i)
+            myCopy(i) = frmGlobal.engineData.waterMethControl.percentArray(i)
         Next
 
         ' Endpoints are not smoothed, so percentStart and percentEnd stay in step with the array.
@@ -776,7 +772,7 @@ Public Class frmWaterMethControl
         For i As Integer = 1 To size - 1
             ' The sum is formed in Int16, so it stays in range only while five times the largest
             ' value fits in 32767.
-            frmGlobal.engineData.waterMethControl.percentArray(i) = (x(i - 1) + 3 * x(i) + x(i + 1)) / 5
+            frmGlobal.engineData.waterMethControl.percentArray(i) = (myCopy(i - 1) + 3 * myCopy(i) + myCopy(i + 1)) / 5
         Next
         loadData()
         ' After loadData, whose setupEnables enables the button.
@@ -817,12 +813,10 @@ Public Class frmWaterMethControl
     ''' wraps to 0, so the twelfth save overwrites the oldest snapshot.
     ''' </summary>
     Private Sub undoSave()
-        Dim length As Int16
         undoButton.Enabled = True
         With frmGlobal.engineData.waterMethControl
             undoFlag(undoCounter) = True
-            length = UBound(.percentArray)
-            For i As Int16 = 0 To length
+            For i As Int16 = 0 To UBound(.percentArray)
                 undoArray(i, undoCounter) = .percentArray(i)
             Next
             undoCounter += 1

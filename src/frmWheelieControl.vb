@@ -251,12 +251,12 @@ Public Class frmWheelieControl
             ' .channel must be a valid index into the combo items filled from wheelieChannelArray.
             channelCombo.SelectedIndex = .channel
 
-            Dim nn As Byte
+            Dim bitMask As Byte
             For ii = 0 To UBound(channelCheck)
                 ' Bit ii of channelEnable corresponds to channelCheck(ii). For example,
                 ' channelEnable = 5 ticks Output #1 and AFR Control.
-                nn = 2 ^ ii
-                If (nn And .channelEnable) Then
+                bitMask = 2 ^ ii
+                If (bitMask And .channelEnable) Then
                     channelCheck(ii).Checked = True
                 Else
                     channelCheck(ii).Checked = False
@@ -297,11 +297,9 @@ Public Class frmWheelieControl
 
     End Sub
     Private Sub moveForm()
-        Dim vertOffset As Single
         Dim i As Integer
 
         Dim h As Single = 20
-        Dim v As Single = 30
 
         ' setupFlag starts True and is cleared by Load only after setupForm has created the
         ' controls positioned here.
@@ -318,12 +316,12 @@ Public Class frmWheelieControl
 
         ' Half the height difference between label and text box, used to centre each box on its
         ' label. It is negative when the box is the taller of the two.
-        Dim rampLabelheight As Single =
+        Dim delta As Single =
             (rampLabel(0).Height - rampText(0).Height) / 2
 
         For i = 0 To 3
             rampLabel(i).Location = New Point(10, 20 + i * (rampText(i).Height + 10))
-            rampText(i).Location = New Point(100, rampLabel(i).Top + rampLabelheight)
+            rampText(i).Location = New Point(100, rampLabel(i).Top + delta)
         Next
         For i = 4 To 7
             rampLabel(i).Location = New Point(rampText(i - 4).Right + 10, rampLabel(i - 4).Top)
@@ -411,31 +409,31 @@ Public Class frmWheelieControl
         End If
         If movePointFlag Then
             With graphData
-                Dim yyy As Single
+                Dim ecuVal As Single
                 .yData(movePointIndex) = e.Y
                 ' This is the inverse of the y mapping in ScalePlot. For example, with windowTop
                 ' 240, windowHeight 180, yMin 0 and yMax 1000, e.Y = 330 gives (420 - 330) * 1000
                 ' / 180 = 500.
-                yyy = (.windowTop + .windowHeight - e.Y) * (.yMax - .yMin) / .windowHeight + .yMin
+                ecuVal = (.windowTop + .windowHeight - e.Y) * (.yMax - .yMin) / .windowHeight + .yMin
                 ' The limit of 0 to 1000 is in controller units and does not depend on yMin or
                 ' yMax.
-                If yyy > 1000 Then
-                    yyy = 1000
+                If ecuVal > 1000 Then
+                    ecuVal = 1000
                 End If
-                If yyy < 0 Then
-                    yyy = 0
+                If ecuVal < 0 Then
+                    ecuVal = 0
                 End If
-                engineData.wheelieControl.percentArray(movePointIndex) = yyy
+                engineData.wheelieControl.percentArray(movePointIndex) = ecuVal
                 newDataFlag = True
 
                 ' The first and last points are also held as percentStart and percentEnd, so
                 ' dragging either of them must update those fields as well.
                 If movePointIndex = UBound(engineData.wheelieControl.percentArray) Then
-                    engineData.wheelieControl.percentEnd = yyy
+                    engineData.wheelieControl.percentEnd = ecuVal
                 End If
 
                 If movePointIndex = 0 Then
-                    engineData.wheelieControl.percentStart = yyy
+                    engineData.wheelieControl.percentStart = ecuVal
                 End If
 
                 updateGraphMove()
@@ -534,8 +532,8 @@ Public Class frmWheelieControl
         If Not setupFlag Then
             With graphData
                 Dim iGrid As Integer
-                Dim vertOffset As Integer
-                vertOffset = 7
+                Dim radius As Integer
+                radius = 7
                 Dim s As Integer = UBound(.xData)
 
                 e.Clear(Color.Black)
@@ -571,12 +569,12 @@ Public Class frmWheelieControl
                 Next
 
                 For iGrid = 0 To s
-                    e.FillEllipse(plotFillBrush1, .xData(iGrid) - vertOffset, .yData(iGrid) - vertOffset, 2 * vertOffset, 2 * vertOffset)
-                    e.DrawEllipse(Pens.Black, .xData(iGrid) - vertOffset, .yData(iGrid) - vertOffset, 2 * vertOffset, 2 * vertOffset)
+                    e.FillEllipse(plotFillBrush1, .xData(iGrid) - radius, .yData(iGrid) - radius, 2 * radius, 2 * radius)
+                    e.DrawEllipse(Pens.Black, .xData(iGrid) - radius, .yData(iGrid) - radius, 2 * radius, 2 * radius)
                 Next
 
                 If Me.movePointFlag Then
-                    e.FillEllipse(Brushes.Red, .xData(movePointIndex) - vertOffset, .yData(movePointIndex) - vertOffset, 2 * vertOffset, 2 * vertOffset)
+                    e.FillEllipse(Brushes.Red, .xData(movePointIndex) - radius, .yData(movePointIndex) - radius, 2 * radius, 2 * radius)
                     updateInfoLabel(True)
                 Else
                     updateInfoLabel(hoverFlag)
@@ -600,11 +598,11 @@ Public Class frmWheelieControl
                 Dim pt0 As Point = New Point(.xCursor(1), .yCursor(1))
                 Dim pt1 As Point = New Point(.xCursor(1) - 4, .yCursor(1) - 8)
                 Dim pt2 As Point = New Point(.xCursor(1) + 4, .yCursor(1) - 8)
-                Dim pt3 As Point() = New Point() {pt0, pt1, pt2}
+                Dim triangle As Point() = New Point() {pt0, pt1, pt2}
 
                 ' The live cursor is drawn only while the feature is enabled.
                 If engineData.wheelieControl.enable > 0 Then
-                    e.FillPolygon(redBrush, pt3)
+                    e.FillPolygon(redBrush, triangle)
                     e.DrawLine(Me.plotCursorPen, .xCursor(0), .yCursor(0), .xCursor(1), .yCursor(1))
                 End If
                 redBrush.Dispose()
@@ -759,15 +757,15 @@ Public Class frmWheelieControl
         If setupFlag Then
             Exit Sub
         End If
-        Dim kk As Byte
+        Dim val As Byte
         If stageEnable.Checked Then
-            kk = 1
+            val = 1
         Else
-            kk = 0
+            val = 0
         End If
         ' Writes only on a real change, because loadData also sets Checked.
-        If kk <> engineData.wheelieControl.enable Then
-            engineData.wheelieControl.enable = kk
+        If val <> engineData.wheelieControl.enable Then
+            engineData.wheelieControl.enable = val
             com.writeWheelie()
             setupEnables()
         End If
@@ -798,19 +796,19 @@ Public Class frmWheelieControl
         Dim maxCount As Integer
         maxCount = UBound(engineData.wheelieControl.rampArray)
 
-        Dim ii As Short
+        Dim wholeStep As Short
         Dim rampDelta As Single
         ' The step per point is rounded to a whole unit and is never less than 1, so the ramp
         ' always rises. For example, start 100 and end 350 over 10 steps gives a step of 25 and
         ' points 100 to 350. Start 100 and end 105 gives 0.5, which rounds to 0 and is raised to
         ' 1, so the points run from 100 to 110.
-        rampDelta = CShort(engineData.wheelieControl.rampEnd - engineData.wheelieControl.rampStart) / maxCount
-        ii = CShort(rampDelta)
-        If ii < 1 Then
-            ii = 1
+        rampDelta = (engineData.wheelieControl.rampEnd - engineData.wheelieControl.rampStart) / maxCount
+        wholeStep = CShort(rampDelta)
+        If wholeStep < 1 Then
+            wholeStep = 1
         End If
         For i As Integer = 0 To maxCount
-            rampDelta = ii * i
+            rampDelta = wholeStep * i
             engineData.wheelieControl.rampArray(i) = engineData.wheelieControl.rampStart + CShort(rampDelta)
         Next
         ' rampEnd is replaced by the last computed point, so it matches the drawn axis. A final
@@ -821,7 +819,6 @@ Public Class frmWheelieControl
     Private Sub ResetButton_Click(sender As Object, e As EventArgs) Handles ResetButton.Click
 
         Dim maxCount As Integer
-        Dim ii As Short
         Dim ds As Single
 
         undoSave()
@@ -830,7 +827,7 @@ Public Class frmWheelieControl
             For i As Integer = 0 To maxCount
                 ' Places each point on a straight line between percentStart and percentEnd. For
                 ' example, 0 and 1000 over 10 steps gives 0, 100, 200 and so on up to 1000.
-                ds = CShort(.percentEnd - .percentStart) / maxCount * i
+                ds = (.percentEnd - .percentStart) / maxCount * i
                 .percentArray(i) = .percentStart + (ds)
             Next
         End With
@@ -899,7 +896,6 @@ Public Class frmWheelieControl
     Private Sub SmoothButton_Click(sender As Object, e As EventArgs) Handles SmoothButton.Click
 
         Dim ii As Integer
-        Dim nCount As Integer
         ii = UBound(engineData.wheelieControl.percentArray)
         Dim pTemp(ii) As Short
         undoSave()
@@ -1008,7 +1004,7 @@ Public Class frmWheelieControl
     Private Sub channelCheck_CheckedChanged(sender As Object, e As EventArgs)
         Dim i As Integer
         i = CInt(CType(sender, CheckBox).Tag)
-        Dim secondByte As Byte = 0
+        Dim channelMask As Byte = 0
         Dim b As Byte = 0
 
         ' loadData sets Checked on every box while setupFlag is on. This guard stops each of those
@@ -1022,24 +1018,19 @@ Public Class frmWheelieControl
         For ii As Integer = 0 To UBound(channelCheck)
             If channelCheck(ii).Checked And channelCheck(ii).Visible Then
                 b = (2 ^ ii)
-                secondByte += b
+                channelMask += b
             End If
         Next
 
-        If secondByte <> engineData.wheelieControl.channelEnable Then
-            engineData.wheelieControl.channelEnable = secondByte
+        If channelMask <> engineData.wheelieControl.channelEnable Then
+            engineData.wheelieControl.channelEnable = channelMask
             com.writeWheelie()
         End If
     End Sub
     Private Function wheelieToEcuUnits(x As Single) As Short
-        Dim w As Short
-        w = voltsToEcuUnits(x)
-        Return w
+        Return voltsToEcuUnits(x)
     End Function
     Private Function ecuUnitsTowheelie(x As Short) As Single
-        Dim w As Single
-        w = x
-        w = ecuUnitsToVolts(x)
-        Return w
+        Return ecuUnitsToVolts(x)
     End Function
 End Class
