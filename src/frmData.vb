@@ -445,16 +445,16 @@ Public Class frmData
             drawItem(.userAnalog(0), False)
             drawItem(.userAnalog(1), False)
             drawItem(.userAnalog(2), False)
-            If engineData.stage(0, engineData.tuneIndex).enable > 0 Or engineData.stage(4, engineData.tuneIndex).enable > 0 Then
+            If engineData.stage(stageOutputOptions.output1, engineData.tuneIndex).enable > 0 Or engineData.stage(stageOutputOptions.closedLoop, engineData.tuneIndex).enable > 0 Then
                 myLabel(0).Visible = True
-                If engineData.stage(0, engineData.tuneIndex).enable > 0 Then
+                If engineData.stage(stageOutputOptions.output1, engineData.tuneIndex).enable > 0 Then
                     myLabel(0).Text = "Output #1 Retard "
-                    If engineData.stage(0, engineData.tuneIndex).rampType = 1 Then
+                    If engineData.stage(stageOutputOptions.output1, engineData.tuneIndex).rampType = 1 Then
                         myLabel(0).Text = myLabel(0).Text & " (Time " & realTimeData.solenoidTime(0).ToString("F2") & " sec)"
                     End If
                 Else
                     myLabel(0).Text = "AFR Control Retard "
-                    If engineData.stage(4, engineData.tuneIndex).rampType = 1 Then
+                    If engineData.stage(stageOutputOptions.closedLoop, engineData.tuneIndex).rampType = 1 Then
                         myLabel(0).Text = myLabel(0).Text & " (Time " & realTimeData.solenoidTime(0).ToString("F2") & " sec)"
                     End If
                 End If
@@ -462,7 +462,7 @@ Public Class frmData
                 myLabel(0).Visible = False
                 myLabel(0).Text = ""
             End If
-            If engineData.stage(1, engineData.tuneIndex).enable > 0 Then
+            If engineData.stage(stageOutputOptions.output2, engineData.tuneIndex).enable > 0 Then
                 If engineData.controllerType = 1 Then
                     myLabel(1).Visible = False
                     myLabel(1).Text = ""
@@ -470,7 +470,7 @@ Public Class frmData
                     myLabel(1).Visible = True
                 End If
                 myLabel(1).Text = "Output #2 Retard "
-                If engineData.stage(1, engineData.tuneIndex).rampType = 1 Then
+                If engineData.stage(stageOutputOptions.output2, engineData.tuneIndex).rampType = 1 Then
                     myLabel(1).Text = myLabel(1).Text & " (Time " & realTimeData.solenoidTime(1).ToString("F2") & " sec)"
                 End If
             Else
@@ -669,18 +669,18 @@ Public Class frmData
     ''' gives a lamp from x 12 to 25. Lime means the output is on, gray means off.
     ''' </summary>
     Protected Overrides Sub OnPaint(e As System.Windows.Forms.PaintEventArgs)
-        Const x As Single = 5
+        Const lampGap As Single = 5
         Dim d As Single
         Dim dotTop As Single
         Dim dotLeft As Single
 
         ' This must match the condition in updateForm that shows myLabel(0), or the lamp will be
         ' drawn beside a hidden label.
-        If engineData.stage(0, engineData.tuneIndex).enable > 0 Or engineData.stage(4, engineData.tuneIndex).enable > 0 Then
+        If engineData.stage(stageOutputOptions.output1, engineData.tuneIndex).enable > 0 Or engineData.stage(stageOutputOptions.closedLoop, engineData.tuneIndex).enable > 0 Then
 
             With e.Graphics
                 d = myLabel(0).Height
-                dotLeft = myLabel(0).Left - d - x
+                dotLeft = myLabel(0).Left - d - lampGap
                 dotTop = myLabel(0).Top
                 If realTimeData.solenoidDigitalOut(0) > 0 Or realTimeData.solenoidDigitalOut(4) > 0 Then
                     .FillEllipse(Brushes.Lime, dotLeft, dotTop, d, d)
@@ -691,9 +691,9 @@ Public Class frmData
                 End If
             End With
         End If
-        If engineData.stage(1, engineData.tuneIndex).enable > 0 And engineData.controllerType <> 1 Then
+        If engineData.stage(stageOutputOptions.output2, engineData.tuneIndex).enable > 0 And engineData.controllerType <> 1 Then
             d = myLabel(1).Height
-            dotLeft = myLabel(1).Left - d - x
+            dotLeft = myLabel(1).Left - d - lampGap
             dotTop = myLabel(1).Top
             If realTimeData.solenoidDigitalOut(1) > 0 Then
                 e.Graphics.FillEllipse(Brushes.Lime, dotLeft, dotTop, d, d)
@@ -705,7 +705,7 @@ Public Class frmData
         End If
         If engineData.heaterEnable > 0 Then
             d = myLabel(2).Height
-            dotLeft = myLabel(2).Left - d - x
+            dotLeft = myLabel(2).Left - d - lampGap
             dotTop = myLabel(2).Top
             If realTimeData.heaterState > 0 Then
                 e.Graphics.FillEllipse(Brushes.Lime, dotLeft, dotTop, d, d)

@@ -144,12 +144,12 @@ Public Class frmHeaterControl
         myText.Text = engineData.heaterPressureSetpoint.ToString("F0")
 
         With engineData
-            ' An out-of-range stored channel falls back to item 0 and raises a critical message
+            ' An out-of-range stored channel falls back to Not Used and raises a critical message
             ' rather than throwing on SelectedIndex.
             If .heaterEnableChannel <= UBound(inputChannelArray) Then
                 myCombo.SelectedIndex = engineData.heaterEnableChannel
             Else
-                myCombo.SelectedIndex = 0
+                myCombo.SelectedIndex = INPUT_CHANNEL_NOT_USED
                 frmMain.myMsgBox("Heater Control: Data Error.", myMsgBoxType.Critical)
             End If
         End With
