@@ -24,7 +24,7 @@ Partial Class frmUsbConfig
     Private Sub InitializeComponent()
         Me.btnReset = New System.Windows.Forms.Button()
         Me.WriteEEprom = New System.Windows.Forms.Button()
-        Me.Button2 = New System.Windows.Forms.Button()
+        Me.btnReadEEprom = New System.Windows.Forms.Button()
         Me.txtResult = New System.Windows.Forms.TextBox()
         Me.btnFindDevices = New System.Windows.Forms.Button()
         Me.SuspendLayout()
@@ -49,15 +49,15 @@ Partial Class frmUsbConfig
         Me.WriteEEprom.Text = "Write EEprom"
         Me.WriteEEprom.UseVisualStyleBackColor = True
         '
-        'Button2
+        'btnReadEEprom
         '
-        Me.Button2.Location = New System.Drawing.Point(15, 279)
-        Me.Button2.Margin = New System.Windows.Forms.Padding(4)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(137, 28)
-        Me.Button2.TabIndex = 7
-        Me.Button2.Text = "Read EEprom"
-        Me.Button2.UseVisualStyleBackColor = True
+        Me.btnReadEEprom.Location = New System.Drawing.Point(15, 279)
+        Me.btnReadEEprom.Margin = New System.Windows.Forms.Padding(4)
+        Me.btnReadEEprom.Name = "btnReadEEprom"
+        Me.btnReadEEprom.Size = New System.Drawing.Size(137, 28)
+        Me.btnReadEEprom.TabIndex = 7
+        Me.btnReadEEprom.Text = "Read EEprom"
+        Me.btnReadEEprom.UseVisualStyleBackColor = True
         '
         'txtResult
         '
@@ -90,7 +90,7 @@ Partial Class frmUsbConfig
         Me.ClientSize = New System.Drawing.Size(729, 674)
         Me.Controls.Add(Me.btnReset)
         Me.Controls.Add(Me.WriteEEprom)
-        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.btnReadEEprom)
         Me.Controls.Add(Me.txtResult)
         Me.Controls.Add(Me.btnFindDevices)
         Me.Name = "frmUsbConfig"
@@ -102,7 +102,7 @@ Partial Class frmUsbConfig
     End Sub
     Friend WithEvents btnReset As System.Windows.Forms.Button
     Friend WithEvents WriteEEprom As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents btnReadEEprom As System.Windows.Forms.Button
     Friend WithEvents txtResult As System.Windows.Forms.TextBox
     Friend WithEvents btnFindDevices As System.Windows.Forms.Button
 End Class

@@ -8,13 +8,13 @@ Public Class frmUsbConfig
 
         InitializeComponent()
         ' The read-back button is hidden.
-        Button2.Visible = False
+        btnReadEEprom.Visible = False
 
         Me.Text = "Maximizer 6 USB Config"
 
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmUsbConfig_Load(sender As Object, e As EventArgs) Handles Me.Load
         myCls()
         myPrint("1 - Find Devices")
         myPrint("2 - Write EEprom")
@@ -26,7 +26,7 @@ Public Class frmUsbConfig
         WriteEEprom.Enabled = False
     End Sub
 
-    Private Sub btn_Click(sender As Object, e As EventArgs) Handles btnFindDevices.Click
+    Private Sub btnFindDevices_Click(sender As Object, e As EventArgs) Handles btnFindDevices.Click
         findDevicesMerge()
     End Sub
 
@@ -207,7 +207,7 @@ Public Class frmUsbConfig
         HighByteUI = CByte(data \ 256)
     End Function
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WriteEEprom.Click
+    Private Sub WriteEEprom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WriteEEprom.Click
         ' The write is done by frmCom; only its Boolean result is logged.
         If frmCom.WriteEEprom() = True Then
             myPrint("Write Success")
@@ -216,7 +216,7 @@ Public Class frmUsbConfig
         End If
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
+    Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
         ' The usb device will stop functioning and must be reloaded.
         ' This will happen on the next screen.
         ftDevice.ResetDevice()
