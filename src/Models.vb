@@ -7,7 +7,7 @@ Partial Public Class FileDownload
     <JsonProperty("cabinetSerial")> Property CabinetSerial As String
 
 
-    <JsonProperty("fileOutputs")> Property FileOuputs As List(Of FileOutput)
+    <JsonProperty("fileOutputs")> Property FileOutputs As List(Of FileOutput)
 End Class
 
 Public Class FileOutput

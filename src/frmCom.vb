@@ -818,7 +818,7 @@ myExit:
                     .outputCurrent1 = SignedIntConversion(inputData(52), inputData(53)) / 10
                     .outputCurrent2 = SignedIntConversion(inputData(54), inputData(55)) / 10
                     .outputCurrent3 = SignedIntConversion(inputData(56), inputData(57)) / 10
-                    .hearterCurrentUnits = SignedIntConversion(inputData(58), inputData(59)) / 10
+                    .heaterCurrentUnits = SignedIntConversion(inputData(58), inputData(59)) / 10
                 End With
             End If
         End If

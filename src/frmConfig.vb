@@ -767,8 +767,8 @@ Partial Public Class frmConfig
 		With lambdaUnitsCombo
 			.Items.Clear()
 			.MyFormatFlag = TextFormatFlags.HorizontalCenter
-			For i = 0 To UBound(frmGlobal.lambdaDisapayArray)
-				.Items.Add(frmGlobal.lambdaDisapayArray(i))
+			For i = 0 To UBound(frmGlobal.lambdaDisplayArray)
+				.Items.Add(frmGlobal.lambdaDisplayArray(i))
 			Next
 			.Width = comboWidth
 			AddHandler .SelectedIndexChanged, AddressOf lambdaUnitsComboSelectedIndexChanged

@@ -20,7 +20,7 @@ Module frmGlobal
     End Enum
 
     ''' <summary>
-    ''' engineData.lambdaUnitsType: 0 shows lambda, 1 shows AFR (lambdaDisapayArray order).
+    ''' engineData.lambdaUnitsType: 0 shows lambda, 1 shows AFR (lambdaDisplayArray order).
     ''' </summary>
     Public Enum lambdaUnitsOptions
         lambda = 0
@@ -89,7 +89,7 @@ Module frmGlobal
     ''' </summary>
     Public lambdaFuelTypeArrayMaster() As String = {"Gasoline", "LPG", "Methanol", "CNG", "E100", "E90", "E85", "E70"}
     Public lambdaFuelTypeArray() As String = {"Gasoline", "LPG", "Methanol", "CNG", "E100", "E90", "E85", "E70"}
-    Public lambdaDisapayArray() As String = {"Lambda", "AFR"}
+    Public lambdaDisplayArray() As String = {"Lambda", "AFR"}
 
     ''' <summary>
     ''' Type 0 is calibrated by the user; the others get their calibration from pickMapCalValues

@@ -220,7 +220,7 @@ Public Class frmHeaterControl
 
                     Case INPUT_CHANNEL_NOT_USED 'no Enable channel defined
                         myLabel(2).Text = "Pressure " & realTimeData.pressure.cal.ToString("F0")
-                        myLabel(4).Text = "Current " & realTimeData.hearterCurrentUnits.ToString("F1") & " amps"
+                        myLabel(4).Text = "Current " & realTimeData.heaterCurrentUnits.ToString("F1") & " amps"
                         myLabel(3).Visible = False
                         ' 99 marks that the readout block below must be skipped; no analog input
                         ' index applies here.
@@ -240,7 +240,7 @@ Public Class frmHeaterControl
                     myLabel(3).Visible = True
                     myLabel(2).Text = "Pressure " & realTimeData.pressure.cal.ToString("F0") & " psi"
                     myLabel(3).Text = "Enable  " & realTimeData.userAnalog(index).volts.ToString("F2") & " volts"
-                    myLabel(4).Text = "Current " & realTimeData.hearterCurrentUnits.ToString("F1") & " amps"
+                    myLabel(4).Text = "Current " & realTimeData.heaterCurrentUnits.ToString("F1") & " amps"
                 End If
 
             Else 'no pressure sensor is enabled

@@ -442,7 +442,7 @@ Public Class frmStage
 
             ' Must come before the rampText(2)/(3) limits below, since it sets rampFormat, rampMax
             ' and rampMin for the current ramp type.
-            setupLables()
+            setupLabels()
 
             With rampText(2)
                 .myFormat = rampFormat
@@ -512,7 +512,7 @@ Public Class frmStage
 
     End Sub
 
-    Private Sub setupLables()
+    Private Sub setupLabels()
         Dim unitsName As String
 
         With engineData.stage(myIndex, engineData.tuneIndex)
@@ -592,7 +592,7 @@ Public Class frmStage
                     rampLabel(3).Text = "Final TPS"
 
                 Case Else
-                    Debug.Print("setupLables: Unknown")
+                    Debug.Print("setupLabels: Unknown")
                     rampFormat = "F0"
                     rampUnits = ""
                     rampName = "Unknown"

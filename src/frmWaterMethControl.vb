@@ -168,7 +168,7 @@ Public Class frmWaterMethControl
             End With
             AddHandler rampText(i).LostFocus, AddressOf rampTextLostFocus
         Next
-        ' Labels 2, 3, 6 and 7 are set in setupLables because they depend on the MAP units.
+        ' Labels 2, 3, 6 and 7 are set in setupLabels because they depend on the MAP units.
         rampLabel(0).Text = "Start Percent"
         rampLabel(1).Text = "Final Percent"
         rampLabel(4).Text = "%"
@@ -213,7 +213,7 @@ Public Class frmWaterMethControl
             End If
 
             ' set ramp units and limits
-            setupLables()
+            setupLabels()
             With rampText(2)
                 .myFormat = rampFormat
                 .myMaxValue = rampMax
@@ -245,7 +245,7 @@ Public Class frmWaterMethControl
     ''' mapUnitsType 1 shows kPa with one decimal, 0 shows psi with two; any other value leaves
     ''' rampUnits and rampFormat unchanged.
     ''' </summary>
-    Private Sub setupLables()
+    Private Sub setupLabels()
         Dim name As String
         With frmGlobal.engineData.waterMethControl
             Select Case frmGlobal.engineData.mapUnitsType

@@ -226,7 +226,7 @@ Public Class frmWheelieControl
             Else
                 stageEnable.Checked = False
             End If
-            setupLables()
+            setupLabels()
             setupChannelCheck()
             With rampText(2)
                 .myFormat = rampFormat
@@ -268,7 +268,7 @@ Public Class frmWheelieControl
         setupEnables()
         Me.Refresh()
     End Sub
-    Private Sub setupLables()
+    Private Sub setupLabels()
         With engineData.wheelieControl
             Select Case .channel
                 Case WHEELIE_CHANNEL_A

@@ -221,7 +221,7 @@ Public Structure realTimeDataType
     Dim heaterOverCurrentCounter As Byte
 
 
-    Dim hearterCurrentUnits As Single
+    Dim heaterCurrentUnits As Single
     Dim outputCurrent0 As Single
     Dim outputCurrent1 As Single
     Dim outputCurrent2 As Single
